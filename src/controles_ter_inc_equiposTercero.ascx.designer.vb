@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Partial Class controles_ter_inc_equiposTercero
+Partial Public Class controles_ter_inc_equiposTercero
     
     '''<summary>
     '''Control lbl_equipo.

@@ -80,10 +80,10 @@ Partial Class controles_ter_inc_equiposTercero
         gri_equipos.Visible = True 'equipo
         bti_editar.Visible = True 'equipo
         bti_nuevo.Visible = f_bol_puedeCrear()
-        lbl_id_catalogo_equipo.Text = My.Resources.res_metadata.cat_catalogo_equipo_catalogo_equipo
-        lbl_id_sucursal.Text = My.Resources.res_metadata.ter_sucursal_sucursal
-        lbl_equipo_serial.Text = My.Resources.res_metadata.equ_equipo_equipo_serial
-        lbl_equipo.Text = My.Resources.res_metadata.equ_equipo_equipo
+        lbl_id_catalogo_equipo.Text = Resources.res_metadata.cat_catalogo_equipo_catalogo_equipo
+        lbl_id_sucursal.Text = Resources.res_metadata.ter_sucursal_sucursal
+        lbl_equipo_serial.Text = Resources.res_metadata.equ_equipo_equipo_serial
+        lbl_equipo.Text = Resources.res_metadata.equ_equipo_equipo
         lbl_subtipocatalogo.Text = web.f_str_textoDesdeArchivoRecurso("res_metadata", "cat_subtipocatalogo_subtipocatalogo")
         lbl_equipoPadre.Text = web.f_str_textoDesdeArchivoRecurso("res_metadata", "equ_equipo_equipo_padre")
         lbl_equipo.Visible = True

@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Partial Class controles_ter_inc_sucursalesContactos
+Partial Public Class controles_ter_inc_sucursalesContactos
     
     '''<summary>
     '''Control trv_sucursales.

@@ -73,9 +73,9 @@ Partial Class controles_ter_inc_sucursalesContactos
                 Dim node As TreeNode = New TreeNode("sucursal", "" & p_int_idTercero)
                 node.SelectAction = TreeNodeSelectAction.Expand
                 node.PopulateOnDemand = True
+                trv_sucursales.Nodes.Add(node)
                 node.Expand()
                 node.Collapse()
-                trv_sucursales.Nodes.Add(node)
             Else
                 trv_sucursales.Nodes(0).Value = "" & p_int_idTercero
                 trv_sucursales.Nodes(0).ChildNodes.Clear()

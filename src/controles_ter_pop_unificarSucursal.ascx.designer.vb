@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Partial Class controles_ter_pop_unificarSucursal
+Partial Public Class controles_ter_pop_unificarSucursal
     
     '''<summary>
     '''Control uni_unificar.

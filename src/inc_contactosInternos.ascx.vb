@@ -277,9 +277,9 @@ Public Class controles_ter_inc_contactosInternos
                 Dim l_ntv_sucursal As New TreeNode("sucursal", "" + CStr(p_int_idTercero))
                 l_ntv_sucursal.SelectAction = System.Web.UI.WebControls.TreeNodeSelectAction.Expand
                 l_ntv_sucursal.PopulateOnDemand = True
+                Me.trv_sucursales.Nodes.Add(l_ntv_sucursal)
                 l_ntv_sucursal.Expand()
                 l_ntv_sucursal.Collapse()
-                Me.trv_sucursales.Nodes.Add(l_ntv_sucursal)
             Else
                 ' On later calls, the root's branches are rebuilt here directly from the current
                 ' partner. This keeps branches loaded for an earlier partner from showing.

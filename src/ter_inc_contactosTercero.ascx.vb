@@ -5,7 +5,7 @@ Imports samm_web
 Imports samm_logica
 
 Partial Class controles_ter_inc_contactosTercero
-    Inherits samm_web.Componente
+    Inherits Componente
 
     Private m_str_tabla As String
 
@@ -290,10 +290,10 @@ Partial Class controles_ter_inc_contactosTercero
                 Dim trn_nodo As TreeNode = New TreeNode("sucursal", "" & p_int_idTercero)
                 trn_nodo.SelectAction = TreeNodeSelectAction.Expand
                 trn_nodo.PopulateOnDemand = True
+                trv_sucursales.Nodes.Add(trn_nodo)
                 trn_nodo.Expand()
                 trn_nodo.Collapse()
 
-                trv_sucursales.Nodes.Add(trn_nodo)
             Else
                 ' Reusing the root for another partner requires clearing its children, or branches
                 ' would be added twice.

@@ -13,7 +13,7 @@ Partial Class controles_ter_inc_equiposSucursal
         ' since the last postback would be missing from the list updated below.
         s_seleccion()
 
-        Dim loc_suc As New capadatos.samm_datos.ter_sucursal(a_int_idRegistro)
+        Dim loc_suc As New capadatos.samm_datos.ter_sucursal(a_int_idRegistro, web.f_int_usuarioActual)
         Dim est_ter As New capadatos.samm_datos.ter_estadoTercero(loc_suc.a_int_id_tercero)
         Dim int_equ As Integer
 
@@ -82,7 +82,7 @@ Partial Class controles_ter_inc_equiposSucursal
 
     Private Sub s_enlazarGrilla(Optional ByVal p_str_filtro As String = "")
         Dim loc_str_filtro As String = "id_sucursal=" + CStr(a_int_idRegistro)
-        Dim loc_ter_sucursal As New capadatos.samm_datos.ter_sucursal(a_int_idRegistro)
+        Dim loc_ter_sucursal As New capadatos.samm_datos.ter_sucursal(a_int_idRegistro, web.f_int_usuarioActual)
 
         ' When the branch has a recursive code, the filter matches every record whose code starts
         ' with it instead of this branch id alone; quotes are doubled for the SQL literal.

@@ -1,0 +1,29 @@
+Namespace Global.capadatos.samm_datos
+
+    ''' <summary>
+    ''' A partner state (catalogue ter_estadoTercero; ter_tercero.id_estadoTercero points here).
+    ''' ter_inc_equiposSucursal builds one with the branch's partner id as its only argument,
+    ''' which is the one-argument (user) form: an unsaved new record that the control never uses.
+    ''' </summary>
+    Public Class ter_estadoTercero
+        Inherits Entidad
+
+        Public Sub New(ByVal p_int_usuario As Integer)
+            MyBase.New("ter_estadoTercero", p_int_usuario)
+        End Sub
+
+        Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
+            MyBase.New("ter_estadoTercero", p_int_id, p_int_usuario)
+        End Sub
+
+        Public Property a_str_estadoTercero() As String
+            Get
+                Return f_str("estadoTercero")
+            End Get
+            Set(ByVal value As String)
+                s_valor("estadoTercero", value)
+            End Set
+        End Property
+
+    End Class
+End Namespace
