@@ -112,6 +112,19 @@ Public Class Navegador
         Return If(m.Success, m.Groups(1).Value, "")
     End Function
 
+    ''' <summary>Whether the element whose id ends with p_sufijo is there and not disabled.</summary>
+    Public Function Habilitado(p_sufijo As String) As Boolean
+        Dim n = Elemento(p_sufijo)
+        Return n IsNot Nothing AndAlso n.Attributes("disabled") Is Nothing
+    End Function
+
+    ''' <summary>Form fields from name, value pairs.</summary>
+    Public Shared Function Campos(ParamArray p_pares As String()) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To p_pares.Length - 2 Step 2 : d(p_pares(i)) = p_pares(i + 1) : Next
+        Return d
+    End Function
+
     Private Function NombreDe(p_nombre As String) As String
         If Doc.DocumentNode.Descendants().Any(Function(n) n.GetAttributeValue("name", "") = p_nombre) Then Return p_nombre
         Return Nombre(p_nombre)
