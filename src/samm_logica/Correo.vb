@@ -35,6 +35,9 @@ Namespace Global.samm_logica.samm_notificacion
                 Dim obj_smtp As SmtpSection = CType(ConfigurationManager.GetSection("system.net/mailSettings/smtp"), SmtpSection)
                 If msg.From Is Nothing Then msg.From = New MailAddress(obj_smtp.From)
                 Using cli As New SmtpClient()
+                    ' Mono's SmtpClient does not take the delivery method and pickup folder from the config.
+                    cli.DeliveryMethod = obj_smtp.DeliveryMethod
+                    If Not String.IsNullOrEmpty(obj_smtp.SpecifiedPickupDirectory.PickupDirectoryLocation) Then cli.PickupDirectoryLocation = obj_smtp.SpecifiedPickupDirectory.PickupDirectoryLocation
                     If cli.DeliveryMethod = SmtpDeliveryMethod.SpecifiedPickupDirectory AndAlso cli.PickupDirectoryLocation.StartsWith("~") Then
                         cli.PickupDirectoryLocation = Web.Hosting.HostingEnvironment.MapPath(cli.PickupDirectoryLocation)
                         IO.Directory.CreateDirectory(cli.PickupDirectoryLocation)
