@@ -124,6 +124,9 @@ Partial Public Class controles_ter_inc_resumenTercero
         dtt_resumenTercero.Columns.Add("dato2")
         dtt_resumenTercero.Columns.Add("separador")
         dtt_resumenTercero.Columns.Add("dato1")
+        For Each drw As DataRow In dtt_resumenTercero.Rows
+            drw("dato1") = drw("dato")
+        Next
         Dim grd As GridView = DirectCast(dtl.Items(2).FindControl("grd"), GridView)
         grd.DataSource = dtt_resumenTercero
         grd.DataBind()

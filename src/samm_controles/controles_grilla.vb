@@ -113,9 +113,13 @@ Namespace Global.samm_controles
             For Each str As String In a_str_columnasTextoCompleto.Split(","c)
                 lst_completas.Add(str.Trim().ToLowerInvariant())
             Next
-            For int_i As Integer = 0 To Math.Min(dtt.Columns.Count, e.Row.Cells.Count) - 1
+            For Each cel As TableCell In e.Row.Cells
+                ' The grid leaves out columns of types it can't show (e.g. untyped expressions), so a
+                ' cell's column is its field's, not the one at its position.
+                Dim fld As BoundField = If(TypeOf cel Is DataControlFieldCell, TryCast(CType(cel, DataControlFieldCell).ContainingField, BoundField), Nothing)
+                Dim int_i As Integer = If(fld Is Nothing, -1, dtt.Columns.IndexOf(fld.DataField))
+                If int_i < 0 Then Continue For
                 Dim str_columna As String = dtt.Columns(int_i).ColumnName
-                Dim cel As TableCell = e.Row.Cells(int_i)
                 If String.Equals(str_columna, "id", StringComparison.OrdinalIgnoreCase) Then
                     cel.Visible = False
                 ElseIf e.Row.RowType = DataControlRowType.Header Then
