@@ -349,12 +349,12 @@ Public Class controles_ter_inc_contactosInternos
                 l_ter_contacto.a_str_contacto = l_seg_usuario.a_str_nombre
                 l_ter_contacto.a_str_Email = l_seg_usuario.a_str_email
                 l_ter_contacto.f_strInsertar(web.f_str_licencia(True), web.f_str_empresaActual("ter_contacto"), Nothing)
-                Me.lbl_mensaje.Text = Resources.res_mensajes.contactoCreado
                 Me.bus_usuario.ValorSeleccionado = 0
                 Me.bus_usuario.s_enlazar()
                 ' Rebinding through s_enlazar refreshes the grid and the exclusion filter, so the
                 ' new user leaves the search.
                 bti_actualizar_Click(Nothing, Nothing)
+                Me.lbl_mensaje.Text = Resources.res_mensajes.contactoCreado
             End If
         Else
             Me.lbl_mensaje.Text = Resources.res_mensajes.noSeleccionUsuario
