@@ -164,7 +164,7 @@ Partial Class controles_ter_inc_sucursalSucursales
     End Sub
     Private Sub s_eliminar()
         If a_int_idRegistro > 0 Then
-            Dim dttSucursales As DataTable = capadatos.samm_datos.ter_sucursal.f_dttter_sucursales("id_sucursal=" & a_int_idRegistro, "", "", "")
+            Dim dttSucursales As DataTable = capadatos.samm_datos.ter_sucursal.f_dttter_sucursales("id_sucursal=" & a_int_idSucursal, "", "", "")
             If dttSucursales.Rows.Count > 0 Then
                 ' Children are deactivated one by one before the selected branch. The first
                 ' failure throws, and children already done stay deactivated.

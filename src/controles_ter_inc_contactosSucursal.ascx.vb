@@ -63,12 +63,12 @@ Partial Class controles_ter_inc_contactosSucursal
         Dim chbx_actualizar As CheckBox
         Dim lbl_id As Label
         Dim cadena As [String] = ""
-        ' Builds the ids of checked rows. For example, rows 12 and 40 give ",12,40", which becomes
-        ' "12,40" once the leading comma is removed.
+        ' Builds the contact ids of checked rows. For example, contacts 12 and 40 give ",12,40",
+        ' which becomes "12,40" once the leading comma is removed.
         For Each fila As GridViewRow In grv_contacto.Rows
             If fila.RowType = DataControlRowType.DataRow Then
                 chbx_actualizar = DirectCast(fila.FindControl("chk_actualizar"), CheckBox)
-                lbl_id = DirectCast(fila.FindControl("lbl_id"), Label)
+                lbl_id = DirectCast(fila.FindControl("lbl_idcontacto"), Label)
                 If chbx_actualizar.Checked = True Then
                     cadena = cadena + "," + lbl_id.Text
                 End If
@@ -124,7 +124,7 @@ Partial Class controles_ter_inc_contactosSucursal
     Private Sub s_eleccionarcaontacto()
         Dim m_sgrPermisos = New Seguridad()
         m_sgrPermisos.s_setPermisos(CInt(web.f_str_rolActual))
-        Dim m_ent_tercero As New ter_tercero(a_int_idRegistro, web.f_int_usuarioActual)
+        Dim m_ent_tercero As New ter_tercero((New ter_sucursal(a_int_idRegistro, -1)).a_int_id_tercero, web.f_int_usuarioActual)
 
         bti_eliminar.Enabled = f_bln_validarPermiso("ter_contacto", "eliminar", True)
         If a_int_idContacto > 0 Then
@@ -284,7 +284,7 @@ Partial Class controles_ter_inc_contactosSucursal
     Public Sub s_eliminar()
 
         If grv_contacto.SelectedIndex > -1 Then
-            Dim m_ent_contactoSucursal As New ter_contacto_sucursal(CInt(DirectCast(grv_contacto.Rows(grv_contacto.SelectedIndex).FindControl("lbl_idcontacto"), Label).Text), web.f_int_usuarioActual)
+            Dim m_ent_contactoSucursal As New ter_contacto_sucursal(CInt(DirectCast(grv_contacto.Rows(grv_contacto.SelectedIndex).FindControl("lbl_id"), Label).Text), web.f_int_usuarioActual)
             ' The link is deactivated, not deleted.
             m_ent_contactoSucursal.a_bol_active = 0
             m_ent_contactoSucursal.f_strActivar(Nothing)
