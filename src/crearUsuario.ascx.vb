@@ -182,6 +182,7 @@ Partial Class controles_ter_pop_crearUsuario
 
         If Me.txt_login.Text.Trim("") = "" Then
             Me.lblMensaje.Text = res_mensajes.usuarioVacio
+            Exit Sub
         End If
 
         If Me.txt_contraseña.Text = txt_confirmarContraseña.Text Then

@@ -124,6 +124,8 @@ Public Class ContactosTerceroTest
         Assert.Contains("El login ya existe", b.Texto)
         b.Clic("popup$ctl$imb_aceptarLogin", l_campos("ana700", "Otra"))
         Assert.Contains("Las contraseñas no coinciden", b.Texto)
+        b.Clic("popup$ctl$imb_aceptarLogin", l_campos("", "Clave700"))
+        Assert.Contains("Escriba el login.", b.Texto)
         Assert.Equal(0L, m_sitio.Escalar("select id_usuario from ter_contacto where id=700"))
 
         Dim l_correos = m_sitio.Correos.Length
