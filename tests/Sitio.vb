@@ -11,7 +11,7 @@ Public Class ColeccionSitio
     Implements ICollectionFixture(Of Sitio)
 End Class
 
-''' <summary>The real site in a temp copy of web/ with a fresh database (db/*.sql + tests/datos.sql),
+''' <summary>The real site in a temp copy of web/ with a fresh database (db/*.sql; each test class adds its own rows),
 ''' served by run.sh (fastcgi-mono-server4 behind nginx) on a free loopback port.</summary>
 Public Class Sitio
     Implements IDisposable
@@ -36,7 +36,7 @@ Public Class Sitio
         Web = Path.Combine(Dir, "web")
         Copiar(Path.Combine(Raiz, "web"), Web)
         Directory.CreateDirectory(Correo)
-        For Each f In Directory.GetFiles(Path.Combine(Raiz, "db"), "*.sql").OrderBy(Function(x) x, StringComparer.Ordinal).Append(Path.Combine(Raiz, "tests/datos.sql"))
+        For Each f In Directory.GetFiles(Path.Combine(Raiz, "db"), "*.sql").OrderBy(Function(x) x, StringComparer.Ordinal)
             Ejecutar(File.ReadAllText(f))
         Next
 

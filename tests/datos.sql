@@ -1,2 +1,0 @@
--- Test rows: run by tests/Sitio.vb after db/*.sql on each fresh test database.
--- Test writers: add the rows your tests read here (partners, branches, contacts, users...).
