@@ -53,7 +53,7 @@ Namespace Global.capadatos.samm_datos
             Dim dat_ahora As Date = Date.Now
             Try
                 Using con As ConexionSql = Conexion.f_con_abrir()
-                    con.f_int_ejecutar("begin", Nothing)
+                    con.f_int_ejecutar("begin transaction", Nothing)
                     Try
                         Dim dtt As DataTable = con.f_dtt_consultar("select id, id_sucursal, active from ter_contacto_sucursal where id_contacto=@p0 order by active desc, id", New Object() {p_int_idContacto})
                         Dim lst_vistas As New List(Of Integer)

@@ -98,7 +98,7 @@ Namespace Global.capadatos.samm_datos
             s_agregar(dtt, "resumen_contactos", f_str_contar("ter_contacto", "id_tercero=@p0", p_str_empresa, p_int_id))
             s_agregar(dtt, "resumen_equipos", f_str_contar("equ_equipo", "id_tercero=@p0", p_str_empresa, p_int_id))
             s_agregar(dtt, "resumen_contratos", f_str_contar("cnt_contrato", "id_tercero=@p0", p_str_empresa, p_int_id))
-            s_agregar(dtt, "resumen_valorCotizacionesMeses", f_str_valor(f_obj_dato("ifnull(sum(valor),0)", "doc_documento_cotizacion", "id_tercero_cliente=@p0 and fecha>=@p1", p_str_empresa, p_int_id, Date.Today.AddMonths(-p_int_meses))))
+            s_agregar(dtt, "resumen_valorCotizacionesMeses", f_str_valor(f_obj_dato("coalesce(sum(valor),0)", "doc_documento_cotizacion", "id_tercero_cliente=@p0 and fecha>=@p1", p_str_empresa, p_int_id, Date.Today.AddMonths(-p_int_meses))))
             s_agregar(dtt, "resumen_solicitudes", f_str_abiertosTotal("doc_documento_solicitud", p_int_id, p_str_empresa))
             s_agregar(dtt, "resumen_ots", f_str_abiertosTotal("doc_documento_ot", p_int_id, p_str_empresa))
             s_agregar(dtt, "resumen_cotizaciones", f_str_contar("doc_documento_cotizacion", "id_tercero_cliente=@p0", p_str_empresa, p_int_id))
@@ -127,7 +127,7 @@ Namespace Global.capadatos.samm_datos
         Public Shared Function f_dtt_resumenProspecto(ByVal p_int_id As Integer, ByVal p_str_empresa As String) As DataTable
             Dim dtt As DataTable = f_dtt_crearResumen()
             s_agregar(dtt, "resumen_cotizaciones", f_str_contar("doc_documento_cotizacion", "id_tercero_cliente=@p0", p_str_empresa, p_int_id))
-            s_agregar(dtt, "resumen_valorCotizaciones", f_str_valor(f_obj_dato("ifnull(sum(valor),0)", "doc_documento_cotizacion", "id_tercero_cliente=@p0", p_str_empresa, p_int_id)))
+            s_agregar(dtt, "resumen_valorCotizaciones", f_str_valor(f_obj_dato("coalesce(sum(valor),0)", "doc_documento_cotizacion", "id_tercero_cliente=@p0", p_str_empresa, p_int_id)))
             Dim obj_fecha As Object = f_obj_dato("max(fecha)", "doc_documento_cotizacion", "id_tercero_cliente=@p0", p_str_empresa, p_int_id)
             Dim str_fecha As String = ""
             If Not IsDBNull(obj_fecha) Then
@@ -170,7 +170,7 @@ Namespace Global.capadatos.samm_datos
         ''' <summary>"open/total" documents of the client; open = state code neither CER nor CAN (or no state).</summary>
         Private Shared Function f_str_abiertosTotal(ByVal p_str_tabla As String, ByVal p_int_id As Integer, ByVal p_str_empresa As String) As String
             Dim str_cliente As String = p_str_tabla & "_id_tercero_cliente=@p0"
-            Dim str_abiertos As String = f_str_contar("vw_" & p_str_tabla, str_cliente & " and ifnull(" & p_str_tabla & "_doc_estadotipodocumento_estadotipodocumento_codigo,'') not in (@p1,@p2)", p_str_empresa, p_int_id, "CER", "CAN")
+            Dim str_abiertos As String = f_str_contar("vw_" & p_str_tabla, str_cliente & " and coalesce(" & p_str_tabla & "_doc_estadotipodocumento_estadotipodocumento_codigo,'') not in (@p1,@p2)", p_str_empresa, p_int_id, "CER", "CAN")
             Return str_abiertos & "/" & f_str_contar("vw_" & p_str_tabla, str_cliente, p_str_empresa, p_int_id)
         End Function
 
