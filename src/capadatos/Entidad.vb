@@ -88,8 +88,7 @@ Namespace Global.capadatos.samm_datos
         ''' <summary>Inserts the record for the company; "" on success, else the error text. a_int_id then holds the new id.</summary>
         Public Function f_strInsertar(ByVal p_str_licencia As String, ByVal p_str_empresa As String, ByVal p_obj_transaccion As Object) As String
             Try
-                Dim lst_campos As New List(Of String)(m_lst_cambios)
-                If Not lst_campos.Contains("active") Then s_valor("active", True)
+                If Not m_lst_cambios.Contains("active") Then s_valor("active", True)
                 If IsNumeric(p_str_empresa) Then s_valor("id_empresa", CInt(p_str_empresa))
                 s_valor("usuarioModificacion", m_int_usuario)
                 s_valor("fechaModificacion", Date.Now)

@@ -75,16 +75,27 @@ Namespace Global.samm_controles
         ''' <summary>Table name without brackets (the view is [vw_&lt;tabla&gt;]).</summary>
         Private ReadOnly Property a_str_tablaVista() As String
             Get
-                Return a_str_tabla.Trim().TrimStart("["c).TrimEnd("]"c)
+                Return f_str_sinCorchetes(a_str_tabla)
             End Get
         End Property
 
         ''' <summary>The text column in brackets.</summary>
         Private ReadOnly Property a_str_campoSql() As String
             Get
-                Return "[" & a_str_campoTexto.Trim().TrimStart("["c).TrimEnd("]"c) & "]"
+                Return "[" & f_str_sinCorchetes(a_str_campoTexto) & "]"
             End Get
         End Property
+
+        Friend Shared Function f_str_sinCorchetes(ByVal p_str_nombre As String) As String
+            Return p_str_nombre.Trim().TrimStart("["c).TrimEnd("]"c)
+        End Function
+
+        ''' <summary>Text column p_str_campo of record p_int_id of the table's view ("" when none).</summary>
+        Friend Shared Function f_str_textoRegistro(ByVal p_str_tabla As String, ByVal p_str_campo As String, ByVal p_int_id As Integer) As String
+            Dim dtt As DataTable = capadatos.samm_datos.Entidad.f_dtt_listar(f_str_sinCorchetes(p_str_tabla), "id=@p0", "", "id,[" & f_str_sinCorchetes(p_str_campo) & "]", "", p_int_id)
+            If dtt.Rows.Count = 0 OrElse IsDBNull(dtt.Rows(0)(1)) Then Return ""
+            Return CStr(dtt.Rows(0)(1))
+        End Function
 #End Region
 
 #Region "controles"
@@ -141,8 +152,7 @@ Namespace Global.samm_controles
             EnsureChildControls()
             m_lbl_seleccion.Text = ""
             If ValorSeleccionado > 0 AndAlso a_str_tablaVista <> "" Then
-                Dim dtt As DataTable = capadatos.samm_datos.Entidad.f_dtt_listar(a_str_tablaVista, "id=@p0", "", "id," & a_str_campoSql, "", ValorSeleccionado)
-                If dtt.Rows.Count > 0 AndAlso Not IsDBNull(dtt.Rows(0)(1)) Then m_lbl_seleccion.Text = HttpUtility.HtmlEncode(CStr(dtt.Rows(0)(1)))
+                m_lbl_seleccion.Text = HttpUtility.HtmlEncode(f_str_textoRegistro(a_str_tabla, a_str_campoTexto, ValorSeleccionado))
             End If
         End Sub
 

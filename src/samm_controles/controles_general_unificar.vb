@@ -58,7 +58,7 @@ Namespace Global.samm_controles
 
         Private ReadOnly Property a_str_tablaSql() As String
             Get
-                Return a_str_tabla.Trim().TrimStart("["c).TrimEnd("]"c)
+                Return busquedaAvanzada.f_str_sinCorchetes(a_str_tabla)
             End Get
         End Property
 #End Region
@@ -121,8 +121,7 @@ Namespace Global.samm_controles
             m_lbl_mensaje.Text = ""
             m_lbl_origen.Text = ""
             If a_int_idOrigen > 0 AndAlso a_str_tablaSql <> "" Then
-                Dim dtt As DataTable = capadatos.samm_datos.Entidad.f_dtt_listar(a_str_tablaSql, "id=@p0", "", "id,[" & a_str_campoTexto & "]", "", a_int_idOrigen)
-                If dtt.Rows.Count > 0 AndAlso Not IsDBNull(dtt.Rows(0)(1)) Then m_lbl_origen.Text = HttpUtility.HtmlEncode(CStr(dtt.Rows(0)(1)))
+                m_lbl_origen.Text = HttpUtility.HtmlEncode(busquedaAvanzada.f_str_textoRegistro(a_str_tabla, a_str_campoTexto, a_int_idOrigen))
             End If
         End Sub
 #End Region

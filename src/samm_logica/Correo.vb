@@ -37,10 +37,13 @@ Namespace Global.samm_logica.samm_notificacion
                 Using cli As New SmtpClient()
                     ' Mono's SmtpClient does not take the delivery method and pickup folder from the config.
                     cli.DeliveryMethod = obj_smtp.DeliveryMethod
-                    If Not String.IsNullOrEmpty(obj_smtp.SpecifiedPickupDirectory.PickupDirectoryLocation) Then cli.PickupDirectoryLocation = obj_smtp.SpecifiedPickupDirectory.PickupDirectoryLocation
-                    If cli.DeliveryMethod = SmtpDeliveryMethod.SpecifiedPickupDirectory AndAlso cli.PickupDirectoryLocation.StartsWith("~") Then
-                        cli.PickupDirectoryLocation = Web.Hosting.HostingEnvironment.MapPath(cli.PickupDirectoryLocation)
-                        IO.Directory.CreateDirectory(cli.PickupDirectoryLocation)
+                    If cli.DeliveryMethod = SmtpDeliveryMethod.SpecifiedPickupDirectory Then
+                        Dim str_carpeta As String = obj_smtp.SpecifiedPickupDirectory.PickupDirectoryLocation
+                        If str_carpeta.StartsWith("~") Then
+                            str_carpeta = Web.Hosting.HostingEnvironment.MapPath(str_carpeta)
+                            IO.Directory.CreateDirectory(str_carpeta)
+                        End If
+                        cli.PickupDirectoryLocation = str_carpeta
                     End If
                     cli.Send(msg)
                 End Using

@@ -10,10 +10,13 @@ Namespace Global.samm_logica
 
         ''' <summary>Whether the user, or a user below, is an active contact of the partner.</summary>
         Public Function f_bol_tienePermisos(ByVal p_int_idTercero As Integer, ByVal p_int_usuario As Integer, ByVal p_str_empresa As String) As Boolean
-            Dim str_usuarios As String = p_int_usuario.ToString()
+            Return Conexion.f_dtt_consultar("select id from ter_contacto where active=1 and id_tercero=@p0 and id_usuario in (" & f_str_usuarioEHijos(p_int_usuario, p_str_empresa) & ")", p_int_idTercero).Rows.Count > 0
+        End Function
+
+        ''' <summary>Comma list of the user and the users below.</summary>
+        Private Shared Function f_str_usuarioEHijos(ByVal p_int_usuario As Integer, ByVal p_str_empresa As String) As String
             Dim str_hijos As String = f_str_filtroUsuariosHijos(p_int_usuario, p_str_empresa, "Hijos")
-            If str_hijos <> "" Then str_usuarios &= "," & str_hijos
-            Return Conexion.f_dtt_consultar("select id from ter_contacto where active=1 and id_tercero=@p0 and id_usuario in (" & str_usuarios & ")", p_int_idTercero).Rows.Count > 0
+            Return p_int_usuario & If(str_hijos = "", "", "," & str_hijos)
         End Function
 
         ''' <summary>
@@ -24,8 +27,7 @@ Namespace Global.samm_logica
             If Aplicacion.f_str_parametroGeneral("administrarContactosXJerarquia", "documentos", p_str_empresa) <> "1" Then Return ""
             Dim dtt As DataTable = Conexion.f_dtt_consultar("select id_perfil from seg_usuario where id=@p0", p_int_usuario)
             If dtt.Rows.Count = 0 OrElse CInt(dtt.Rows(0)(0)) = 1 Then Return ""
-            Dim str_hijos As String = f_str_filtroUsuariosHijos(p_int_usuario, p_str_empresa, "Hijos")
-            Return p_int_usuario & If(str_hijos = "", "", "," & str_hijos)
+            Return f_str_usuarioEHijos(p_int_usuario, p_str_empresa)
         End Function
 
         ''' <summary>Comma list of the active users below the user, at any depth ("Hijos").</summary>
