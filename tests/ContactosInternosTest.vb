@@ -25,24 +25,6 @@ Public Class ContactosInternosTest
               (932, 940, 912, 1), (933, 950, 914, 1), (934, 951, 914, 1), (935, 960, 916, 1), (936, 960, 917, 0);")
     End Sub
 
-    Private Function Navegar(p_usuario As Integer, p_path As String) As Navegador
-        Dim b As New Navegador(m_sitio)
-        b.Ingresar(p_usuario)
-        b.Abrir(p_path)
-        Return b
-    End Function
-
-    ''' <summary>Runs p_accion with the general parameter set to p_valor, then puts the old value back.</summary>
-    Private Sub ConParametro(p_nombre As String, p_grupo As String, p_valor As String, p_accion As Action)
-        Dim anterior = m_sitio.Escalar("select valor from gen_config where nombre=@p0 and grupo=@p1", p_nombre, p_grupo)
-        m_sitio.Ejecutar("update gen_config set valor=@p2 where nombre=@p0 and grupo=@p1", p_nombre, p_grupo, p_valor)
-        Try
-            p_accion()
-        Finally
-            m_sitio.Ejecutar("update gen_config set valor=@p2 where nombre=@p0 and grupo=@p1", p_nombre, p_grupo, anterior)
-        End Try
-    End Sub
-
     ''' <summary>Searches p_texto in the lookup p_bus; the values offered.</summary>
     Private Function Buscar(b As Navegador, p_bus As String, p_texto As String) As String()
         b.Boton("pestana$" & p_bus & "$btn_buscar", New Dictionary(Of String, String) From {{"pestana$" & p_bus & "$txt_texto", p_texto}})
@@ -67,7 +49,7 @@ Public Class ContactosInternosTest
 
     <Fact>
     Public Sub Tercero_ListaContactosInternosYBuscaUsuariosSinVincular()
-        Dim b = Navegar(1, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
         Assert.Contains("CInt uno", b.Texto)
         Assert.Contains("CInt cinco", b.Texto)
         Assert.DoesNotContain("CExt cuatro", b.Texto)
@@ -79,9 +61,9 @@ Public Class ContactosInternosTest
         Assert.DoesNotContain("902", ofrecidos)
         Assert.DoesNotContain("905", ofrecidos)
         ' Under the hierarchy a staff user may only link himself and the users below (902, linked).
-        ConParametro("administrarContactosXJerarquia", "documentos", "1",
+        m_sitio.ConParametro("administrarContactosXJerarquia", "documentos", "1",
             Sub()
-                b = Navegar(901, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
+                b = Navegador.Abierto(m_sitio, 901, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
                 b.Clic("pestana$btn_nuevo")
                 Assert.Equal({"901"}, Buscar(b, "bus_usuario", "ci9"))
             End Sub)
@@ -89,7 +71,7 @@ Public Class ContactosInternosTest
 
     <Fact>
     Public Sub Tercero_ElegirContactoMarcaSusSucursalesYBotonesPorPermiso()
-        Dim b = Navegar(1, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
         b.Evento("pestana$grd_contacto$grd", "Select$0")
         Assert.Equal(New Dictionary(Of String, Boolean) From {{"Suc910", True}, {"Suc911", False}}, Arbol(b))
         Assert.True(b.Habilitado("pestana_btnEliminar"))
@@ -98,7 +80,7 @@ Public Class ContactosInternosTest
         Assert.Equal({False, False}, Arbol(b).Values.ToArray())
         ' Profile 2 may edit but not delete; profile 3 neither.
         For Each u In {901, 904}
-            b = Navegar(u, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
+            b = Navegador.Abierto(m_sitio, u, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
             b.Evento("pestana$grd_contacto$grd", "Select$0")
             Assert.False(b.Habilitado("pestana_btnEliminar"))
             Assert.Equal(u <> 904, b.Habilitado("pestana_btn_editar"))
@@ -109,7 +91,7 @@ Public Class ContactosInternosTest
 
     <Fact>
     Public Sub Tercero_GuardaLasSucursalesDelContacto()
-        Dim b = Navegar(1, "/forms/ter/ter_tercero.aspx?id=901&tab=5")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_tercero.aspx?id=901&tab=5")
         b.Evento("pestana$grd_contacto$grd", "Select$0")
         Assert.Equal({True, False}, Arbol(b).Values.ToArray())
         b.Clic("pestana$btn_aceptar", New Dictionary(Of String, String) From {{"pestana_trv_sucursales_cs_0_0", Nothing}, {"pestana_trv_sucursales_cs_0_1", "on"}})
@@ -118,7 +100,7 @@ Public Class ContactosInternosTest
 
     <Fact>
     Public Sub Tercero_EliminaElContactoTrasConfirmar()
-        Dim b = Navegar(1, "/forms/ter/ter_tercero.aspx?id=906&tab=5")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_tercero.aspx?id=906&tab=5")
         b.Evento("pestana$grd_contacto$grd", "Select$0")
         b.Clic("pestana$btnEliminar")
         Assert.Contains("¿Está seguro de eliminar", b.Texto)
@@ -130,14 +112,14 @@ Public Class ContactosInternosTest
 
     <Fact>
     Public Sub Tercero_AgregaContactoDesdeUnUsuario()
-        Dim b = Navegar(1, "/forms/ter/ter_tercero.aspx?id=902&tab=5")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_tercero.aspx?id=902&tab=5")
         Assert.Null(b.Elemento("pestana_tblNuevoContacto"))
         b.Clic("pestana$btn_nuevo")
         Assert.NotNull(b.Elemento("pestana_tblNuevoContacto"))
         b.Clic("pestana$btn_nuevo")
         Assert.Null(b.Elemento("pestana_tblNuevoContacto"))
         ' With the parameter off picking a user creates nothing.
-        ConParametro("CREARTERCEROCONTACTOASIGNARUSUARIO", "suc", "false",
+        m_sitio.ConParametro("CREARTERCEROCONTACTOASIGNARUSUARIO", "suc", "false",
             Sub()
                 b.Clic("pestana$btn_nuevo")
                 Assert.Contains("908", Buscar(b, "bus_usuario", "ci908"))
@@ -145,7 +127,7 @@ Public Class ContactosInternosTest
                 Assert.Equal(0L, m_sitio.Escalar("select count(*) from ter_contacto where id_tercero=902"))
                 Assert.DoesNotContain("Se creó el contacto", b.Texto)
             End Sub)
-        b = Navegar(1, "/forms/ter/ter_tercero.aspx?id=902&tab=5")
+        b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_tercero.aspx?id=902&tab=5")
         b.Clic("pestana$btn_nuevo")
         Assert.Contains("903", Buscar(b, "bus_usuario", "ci903"))
         Elegir(b, "bus_usuario", 903)
@@ -159,7 +141,7 @@ Public Class ContactosInternosTest
 
     <Fact>
     Public Sub Sucursal_ListaYAgregaContactosInternos()
-        Dim b = Navegar(1, "/forms/ter/ter_sucursal.aspx?id=914&tab=1")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=914&tab=1")
         Assert.Contains("CSuc nueve", b.Texto)
         Assert.DoesNotContain("CSuc externo", b.Texto)
         Assert.Equal({"952", "954"}, Buscar(b, "bus_contactos", "CSuc").OrderBy(Function(x) x).ToArray())
@@ -168,19 +150,19 @@ Public Class ContactosInternosTest
         Assert.Equal({914L}, Sucursales(952))
         Assert.Contains("CSuc diez", b.Elemento("pestana_gri_contactos").InnerText)
         ' Under the hierarchy: only contacts of the users below (913), and adding needs rights over the partner.
-        ConParametro("administrarContactosXJerarquia", "documentos", "1",
+        m_sitio.ConParametro("administrarContactosXJerarquia", "documentos", "1",
             Sub()
-                b = Navegar(912, "/forms/ter/ter_sucursal.aspx?id=914&tab=1")
+                b = Navegador.Abierto(m_sitio, 912, "/forms/ter/ter_sucursal.aspx?id=914&tab=1")
                 Assert.True(b.Habilitado("pestana_bti_agregar"))
                 Assert.Equal({"954"}, Buscar(b, "bus_contactos", "CSuc"))
-                b = Navegar(912, "/forms/ter/ter_sucursal.aspx?id=915&tab=1")
+                b = Navegador.Abierto(m_sitio, 912, "/forms/ter/ter_sucursal.aspx?id=915&tab=1")
                 Assert.False(b.Habilitado("pestana_bti_agregar"))
             End Sub)
     End Sub
 
     <Fact>
     Public Sub Contacto_MarcaYGuardaSusSucursales()
-        Dim b = Navegar(1, "/forms/ter/ter_contacto.aspx?id=960")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_contacto.aspx?id=960")
         Assert.Equal(New Dictionary(Of String, Boolean) From {{"Suc916-C1", True}, {"Suc917", False}, {"Suc918", False}}, Arbol(b))
         b.Clic("pestana$btn_aceptar", New Dictionary(Of String, String) From {{"pestana_trv_sucursales_cs_0_0", Nothing}, {"pestana_trv_sucursales_cs_0_1", "on"}, {"pestana_trv_sucursales_cs_0_2", "on"}})
         Assert.Equal({917L, 918L}, Sucursales(960))

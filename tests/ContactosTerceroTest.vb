@@ -29,9 +29,7 @@ Public Class ContactosTerceroTest
 
     ''' <summary>Signs in, opens the partner's contacts tab and, when given, selects the contact's row.</summary>
     Private Function Abrir(p_tercero As Integer, Optional p_contacto As Integer = 0, Optional p_usuario As Integer = 1) As Navegador
-        Dim b As New Navegador(m_sitio)
-        b.Ingresar(p_usuario)
-        b.Abrir("/forms/ter/ter_tercero.aspx?id=" & p_tercero)
+        Dim b = Navegador.Abierto(m_sitio, p_usuario, "/forms/ter/ter_tercero.aspx?id=" & p_tercero)
         If p_contacto > 0 Then b.Evento("pestana$grv_contacto", "Select$" & Ids(b).IndexOf(p_contacto.ToString()))
         Return b
     End Function

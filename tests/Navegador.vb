@@ -96,6 +96,14 @@ Public Class Navegador
         Return Boton("btn_ingresar", New Dictionary(Of String, String) From {{Nombre("drp_usuario"), p_idUsuario.ToString()}})
     End Function
 
+    ''' <summary>A browser signed in as the user, on page p_path.</summary>
+    Public Shared Function Abierto(p_sitio As Sitio, p_idUsuario As Integer, p_path As String) As Navegador
+        Dim b As New Navegador(p_sitio)
+        b.Ingresar(p_idUsuario)
+        b.Abrir(p_path)
+        Return b
+    End Function
+
     ''' <summary>The first element whose id ends with p_sufijo (Nothing when none).</summary>
     Public Function Elemento(p_sufijo As String) As HtmlNode
         Return Doc.DocumentNode.Descendants().FirstOrDefault(Function(n) n.Id <> "" AndAlso n.Id.EndsWith(p_sufijo, StringComparison.Ordinal))

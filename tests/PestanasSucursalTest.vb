@@ -35,13 +35,6 @@ Public Class PestanasSucursalTest
         Next
     End Sub
 
-    Private Function Navegar(p_usuario As Integer, p_path As String) As Navegador
-        Dim b As New Navegador(m_sitio)
-        b.Ingresar(p_usuario)
-        b.Abrir(p_path)
-        Return b
-    End Function
-
     ''' <summary>Data rows of the table whose id ends with p_id (not the pager).</summary>
     Private Shared Function Filas(b As Navegador, p_id As String) As List(Of HtmlNode)
         Return b.Elemento(p_id).Elements("tr").Where(Function(r) r.Element("td") IsNot Nothing AndAlso r.SelectSingleNode("td/table") Is Nothing).ToList()
@@ -57,7 +50,7 @@ Public Class PestanasSucursalTest
 
     <Fact>
     Public Sub ContactosListaYSeleccion()
-        Dim b = Navegar(1, "/forms/ter/ter_sucursal.aspx?id=1010")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=1010")
         Assert.Contains("PS Ana", b.Texto) : Assert.Contains("PS Beto", b.Texto)
         Assert.DoesNotContain("PS Dario", b.Texto)  ' staff user: not an external contact
         Assert.False(b.Habilitado("pestana_bti_eliminar"))
@@ -74,7 +67,7 @@ Public Class PestanasSucursalTest
         Assert.False(b.Habilitado("pestana_btn_nuevoUsuario"))
 
         ' A role without delete permission.
-        b = Navegar(1053, "/forms/ter/ter_sucursal.aspx?id=1010")
+        b = Navegador.Abierto(m_sitio, 1053, "/forms/ter/ter_sucursal.aspx?id=1010")
         b.Evento("pestana$grv_contacto", "Select$0")
         Assert.False(b.Habilitado("pestana_bti_eliminar"))
         Assert.True(b.Habilitado("pestana_btn_nuevoUsuario"))
@@ -82,22 +75,20 @@ Public Class PestanasSucursalTest
 
     <Fact>
     Public Sub ContactosDeVendedorConClientesAsociados()
-        m_sitio.Ejecutar("update gen_config set valor='1' where nombre='cotizarClientesAsociados' and grupo='documentos'")
-        Try
-            ' The branch's links whatever the contact's user; with none, the links of all the partner's contacts.
-            Dim b = Navegar(1052, "/forms/ter/ter_sucursal.aspx?id=1010")
-            Assert.Contains("PS Dario", b.Texto) : Assert.DoesNotContain("PS Eva", b.Texto)
-            b.Abrir("/forms/ter/ter_sucursal.aspx?id=1011")
-            Assert.Contains("PS Eva", b.Texto) : Assert.Contains("PS Dario", b.Texto)
-            Assert.DoesNotContain("PS Fede", b.Texto)
-        Finally
-            m_sitio.Ejecutar("update gen_config set valor='0' where nombre='cotizarClientesAsociados' and grupo='documentos'")
-        End Try
+        m_sitio.ConParametro("cotizarClientesAsociados", "documentos", "1",
+            Sub()
+                ' The branch's links whatever the contact's user; with none, the links of all the partner's contacts.
+                Dim b = Navegador.Abierto(m_sitio, 1052, "/forms/ter/ter_sucursal.aspx?id=1010")
+                Assert.Contains("PS Dario", b.Texto) : Assert.DoesNotContain("PS Eva", b.Texto)
+                b.Abrir("/forms/ter/ter_sucursal.aspx?id=1011")
+                Assert.Contains("PS Eva", b.Texto) : Assert.Contains("PS Dario", b.Texto)
+                Assert.DoesNotContain("PS Fede", b.Texto)
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub AgregarContactoExistente()
-        Dim b = Navegar(1, "/forms/ter/ter_sucursal.aspx?id=1016")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=1016")
         b.Boton("pestana$bus_contactos$btn_buscar", Navegador.Campos("pestana$bus_contactos$txt_texto", "PS "))
         Dim ofrecidos = b.Elemento("pestana_bus_contactos_lst_resultados").Descendants("option").Select(Function(o) o.InnerText).ToList()
         Assert.Contains("PS Carla", ofrecidos) : Assert.Contains("PS Beto", ofrecidos)
@@ -110,7 +101,7 @@ Public Class PestanasSucursalTest
 
     <Fact>
     Public Sub QuitarContacto()
-        Dim b = Navegar(1, "/forms/ter/ter_sucursal.aspx?id=1017")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=1017")
         b.Evento("pestana$grv_contacto", "Select$" & Indice(b, "pestana_grv_contacto", "PS Ana"))
         b.Clic("pestana$bti_eliminar")
         Assert.Equal(0L, m_sitio.Escalar("select active from ter_contacto_sucursal where id=1037"))
@@ -120,7 +111,7 @@ Public Class PestanasSucursalTest
 
     <Fact>
     Public Sub CrearUsuarioDesdeLaSucursal()
-        Dim b = Navegar(1, "/forms/ter/ter_sucursal.aspx?id=1018")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=1018")
         b.Evento("pestana$grv_contacto", "Select$0")
         b.Clic("pestana$btn_nuevoUsuario")
         Assert.NotNull(b.Elemento("popup_ctl_txt_login"))
@@ -133,7 +124,7 @@ Public Class PestanasSucursalTest
 
     <Fact>
     Public Sub ActualizarContactosConDatosDeLaSucursal()
-        Dim b = Navegar(1, "/forms/ter/ter_sucursal.aspx?id=1014")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=1014")
         Dim gina = Filas(b, "pestana_grv_contacto")(Indice(b, "pestana_grv_contacto", "PS Gina"))
         b.Clic("pestana$btn_actuaCont", Navegador.Campos(Casilla(gina), "on"))
         b.Clic("popup$ctl$btn_aceptar", Navegador.Campos("popup$ctl$chk_dir", "on", "popup$ctl$chk_tel", "on"))
@@ -144,7 +135,7 @@ Public Class PestanasSucursalTest
 
     <Fact>
     Public Sub EquiposDeLaSucursal()
-        Dim b = Navegar(1, "/forms/ter/ter_sucursal.aspx?id=1010&tab=2")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=1010&tab=2")
         Dim f = Filas(b, "pestana_grd_equiposSucursal")
         Assert.Equal(10, f.Count)
         Dim largo = f(0).SelectNodes("td")(2)   ' S1071
@@ -177,11 +168,11 @@ Public Class PestanasSucursalTest
     <Fact>
     Public Sub ArbolDeSubsucursales()
         ' A role without delete permission may edit but not delete.
-        Dim b = Navegar(1053, "/forms/ter/ter_sucursal.aspx?id=1004&tab=3")
+        Dim b = Navegador.Abierto(m_sitio, 1053, "/forms/ter/ter_sucursal.aspx?id=1004&tab=3")
         b.Evento("pestana$trv_sucursales", "sel|0_0")
         Assert.False(b.Habilitado("pestana_btnEliminar")) : Assert.True(b.Habilitado("pestana_btn_editar"))
 
-        b = Navegar(1, "/forms/ter/ter_sucursal.aspx?id=1004&tab=3")
+        b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=1004&tab=3")
         Assert.Contains("PS Nieto A1", b.Texto) : Assert.Contains("PS Hijo B", b.Texto)
         b.Evento("pestana$trv_sucursales", "sel|0_0")
         Assert.Contains("&amp;id=1005", b.Elemento("pestana_btn_editar").GetAttributeValue("onclick", ""))

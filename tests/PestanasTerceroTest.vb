@@ -30,9 +30,7 @@ Public Class PestanasTerceroTest
     End Sub
 
     Private Function Navegar(p_usuario As Integer, p_tercero As Integer, p_tab As Integer) As Navegador
-        Dim b As New Navegador(m_sitio)
-        b.Ingresar(p_usuario)
-        b.Abrir("/forms/ter/ter_tercero.aspx?id=" & p_tercero & "&tab=" & p_tab)
+        Dim b = Navegador.Abierto(m_sitio, p_usuario, "/forms/ter/ter_tercero.aspx?id=" & p_tercero & "&tab=" & p_tab)
         Assert.True(b.Estado = Net.HttpStatusCode.OK, b.Texto)
         Return b
     End Function
@@ -102,18 +100,16 @@ Public Class PestanasTerceroTest
 
     <Fact>
     Public Sub Sucursales_JerarquiaNiegaSinDerechos()
-        m_sitio.Ejecutar("update gen_config set valor='1' where nombre='administrarContactosXJerarquia' and grupo='documentos'")
-        Try
-            ' 801 is no contact of partner 800 (nor above one); 800 is its contact.
-            Dim b = Navegar(801, 800, 1)
-            Assert.False(b.Habilitado("pestana_bti_nuevo"))
-            Assert.False(b.Habilitado("pestana_bti_editar"))
-            b = Navegar(800, 800, 1)
-            Assert.True(b.Habilitado("pestana_bti_nuevo"))
-            Assert.True(b.Habilitado("pestana_bti_editar"))
-        Finally
-            m_sitio.Ejecutar("update gen_config set valor='0' where nombre='administrarContactosXJerarquia' and grupo='documentos'")
-        End Try
+        m_sitio.ConParametro("administrarContactosXJerarquia", "documentos", "1",
+            Sub()
+                ' 801 is no contact of partner 800 (nor above one); 800 is its contact.
+                Dim b = Navegar(801, 800, 1)
+                Assert.False(b.Habilitado("pestana_bti_nuevo"))
+                Assert.False(b.Habilitado("pestana_bti_editar"))
+                b = Navegar(800, 800, 1)
+                Assert.True(b.Habilitado("pestana_bti_nuevo"))
+                Assert.True(b.Habilitado("pestana_bti_editar"))
+            End Sub)
     End Sub
 
     <Fact>

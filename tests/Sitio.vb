@@ -130,6 +130,17 @@ Public Class Sitio
     End Function
 
     ''' <summary>First column of the first row (Nothing when none); SQLite integers come as Long.</summary>
+    ''' <summary>Runs p_accion with the general parameter set to p_valor, then puts the old value back.</summary>
+    Public Sub ConParametro(p_nombre As String, p_grupo As String, p_valor As String, p_accion As Action)
+        Dim anterior = Escalar("select valor from gen_config where nombre=@p0 and grupo=@p1", p_nombre, p_grupo)
+        Ejecutar("update gen_config set valor=@p2 where nombre=@p0 and grupo=@p1", p_nombre, p_grupo, p_valor)
+        Try
+            p_accion()
+        Finally
+            Ejecutar("update gen_config set valor=@p2 where nombre=@p0 and grupo=@p1", p_nombre, p_grupo, anterior)
+        End Try
+    End Sub
+
     Public Function Escalar(sql As String, ParamArray params As Object()) As Object
         Using c = Conectar()
             Dim v = Comando(c, sql, params).ExecuteScalar()

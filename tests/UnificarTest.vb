@@ -38,9 +38,7 @@ insert into cnt_contrato (id, contrato, id_tercero, id_sucursal) values (1100, '
     ''' <summary>Opens the page, clicks btn_unificar, searches p_texto in the popup's destination
     ''' lookup, picks p_destino, clicks the popup's Unificar button; returns the browser.</summary>
     Private Function Unificar(p_pagina As String, p_origen As Integer, p_texto As String, p_destino As Integer) As Navegador
-        Dim b As New Navegador(m_sitio)
-        b.Ingresar(1)
-        b.Abrir($"/forms/ter/{p_pagina}.aspx?id={p_origen}")
+        Dim b = Navegador.Abierto(m_sitio, 1, $"/forms/ter/{p_pagina}.aspx?id={p_origen}")
         b.Clic("btn_unificar")
         Dim l_bus = b.Nombre("uni_unificar_bus_destino_txt_texto").Replace("$txt_texto", "")
         b.Boton(l_bus & "$btn_buscar", New Dictionary(Of String, String) From {{l_bus & "$txt_texto", p_texto}})
@@ -61,9 +59,7 @@ insert into cnt_contrato (id, contrato, id_tercero, id_sucursal) values (1100, '
     <Fact>
     Public Sub UnificaTercero()
         ' Accepting without a destination only asks for one.
-        Dim b As New Navegador(m_sitio)
-        b.Ingresar(1)
-        b.Abrir("/forms/ter/ter_tercero.aspx?id=1100")
+        Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_tercero.aspx?id=1100")
         b.Clic("btn_unificar")
         Assert.Contains("Unif Tercero Origen", b.Elemento("uni_unificar_lbl_origen").InnerText)
         b.Boton("uni_unificar_btn_unificar")
