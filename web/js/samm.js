@@ -19,7 +19,7 @@ function HandleCheckbox(evt) {
     if (!src || src.type !== 'checkbox') return;
     var tabla = src.closest('table');
     var hijos = tabla ? tabla.nextElementSibling : null;
-    if (hijos && hijos.tagName === 'DIV') {
+    if (hijos && (hijos.tagName === 'DIV' || hijos.tagName === 'SPAN')) {
         var chks = hijos.querySelectorAll('input[type=checkbox]');
         for (var i = 0; i < chks.length; i++) chks[i].checked = src.checked;
     }
