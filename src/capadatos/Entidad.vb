@@ -75,11 +75,6 @@ Namespace Global.capadatos.samm_datos
             Return obj IsNot Nothing AndAlso CBool(obj)
         End Function
 
-        Protected Function f_dat(ByVal p_str_campo As String) As Date
-            Dim obj As Object = f_obj(p_str_campo)
-            Return If(obj Is Nothing, Date.MinValue, CDate(obj))
-        End Function
-
         Protected Sub s_valor(ByVal p_str_campo As String, ByVal p_obj_valor As Object)
             m_dic_valores(p_str_campo) = p_obj_valor
             If Not m_lst_cambios.Contains(p_str_campo) Then m_lst_cambios.Add(p_str_campo)

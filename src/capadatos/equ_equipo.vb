@@ -4,10 +4,6 @@ Namespace Global.capadatos.samm_datos
     Public Class equ_equipo
         Inherits Entidad
 
-        Public Sub New(ByVal p_int_usuario As Integer)
-            MyBase.New("equ_equipo", p_int_usuario)
-        End Sub
-
         Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
             MyBase.New("equ_equipo", p_int_id, p_int_usuario)
         End Sub

@@ -4,10 +4,6 @@ Namespace Global.capadatos.samm_datos
     Public Class seg_perfil
         Inherits Entidad
 
-        Public Sub New(ByVal p_int_usuario As Integer)
-            MyBase.New("seg_perfil", p_int_usuario)
-        End Sub
-
         Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
             MyBase.New("seg_perfil", p_int_id, p_int_usuario)
         End Sub

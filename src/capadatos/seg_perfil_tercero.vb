@@ -2,18 +2,8 @@ Namespace Global.capadatos.samm_datos
 
     ''' <summary>A profile that the users of a partner may get. Table seg_perfil_tercero.</summary>
     Public Class seg_perfil_tercero
-        Inherits Entidad
-
-        Public Sub New(ByVal p_int_usuario As Integer)
-            MyBase.New("seg_perfil_tercero", p_int_usuario)
-        End Sub
-
-        Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-            MyBase.New("seg_perfil_tercero", p_int_id, p_int_usuario)
-        End Sub
-
         Public Shared Function f_dttseg_perfil_terceros(ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_str_columnas As String, ByVal p_str_empresa As String) As DataTable
-            Return f_dtt_listar("seg_perfil_tercero", p_str_filtro, p_str_orden, p_str_columnas, p_str_empresa)
+            Return Entidad.f_dtt_listar("seg_perfil_tercero", p_str_filtro, p_str_orden, p_str_columnas, p_str_empresa)
         End Function
 
     End Class

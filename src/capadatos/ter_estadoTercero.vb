@@ -12,18 +12,5 @@ Namespace Global.capadatos.samm_datos
             MyBase.New("ter_estadoTercero", p_int_usuario)
         End Sub
 
-        Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-            MyBase.New("ter_estadoTercero", p_int_id, p_int_usuario)
-        End Sub
-
-        Public Property a_str_estadoTercero() As String
-            Get
-                Return f_str("estadoTercero")
-            End Get
-            Set(ByVal value As String)
-                s_valor("estadoTercero", value)
-            End Set
-        End Property
-
     End Class
 End Namespace
