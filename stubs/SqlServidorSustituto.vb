@@ -4,7 +4,6 @@
 ' string literal (to ||) and a number glued to and/or ("5and" to "5 and"). Values travel as
 ' parameters @p0, @p1, ...
 Imports Mono.Data.Sqlite
-Imports System.Text
 Imports System.Text.RegularExpressions
 
 Namespace Global.SqlServidorSustituto
@@ -90,7 +89,6 @@ Namespace Global.SqlServidorSustituto
 
         ''' <summary>Rewrites the T-SQL forms that SQLite reads otherwise; string literals are left as they are.</summary>
         Public Shared Function f_str_traducir(ByVal p_str_sql As String) As String
-            Dim sb As New StringBuilder()
             Dim lst_partes As New List(Of String)
             ' Split into code and literal parts: even indexes are code, odd ones literals.
             Dim int_inicio As Integer = 0
