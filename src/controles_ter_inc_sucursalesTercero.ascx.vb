@@ -47,8 +47,8 @@ Partial Class controles_ter_inc_sucursalesTercero
             Dim p_blb_permisoEliminar As Boolean
             Dim p_seg As New Seguridad
             p_seg.s_setPermisos(web.f_str_rolActual)
-            p_blb_permisoEliminar = p_seg.f_bln_tienePermiso("ter_sucursal", "eliminar")
-            p_blb_permisoModificar = p_seg.f_bln_tienePermiso("ter_sucursal", "editar")
+            p_blb_permisoEliminar = p_seg.f_bln_tienePermiso("ter_sucursal", "eliminar") And f_bln_permisoComercial(a_int_idTerceroSeleccionado)
+            p_blb_permisoModificar = p_seg.f_bln_tienePermiso("ter_sucursal", "editar") And f_bln_permisoComercial(a_int_idTerceroSeleccionado)
 
             If p_blb_permisoModificar Then
                 bti_editar.OnClientClick = "popup_ventanaNuevo('ter_sucursal','' ,'' ,'' ,'&id=" & gri_sucursales.a_int_valorSeleccionado & "');return false;"
@@ -206,7 +206,8 @@ Partial Class controles_ter_inc_sucursalesTercero
 
     Private Sub s_buscarHijos(ByRef p_dtt_tablaNueva As DataTable, ByVal p_dtt_tablaOriginal As DataTable, ByVal p_int_padre As Integer)
         For Each p_dtr_sucursal As DataRow In p_dtt_tablaOriginal.Rows
-            If p_dtr_sucursal("id_sucursal") = p_int_padre Then
+            ' At the top, a row whose parent is not among the rows (filtered out) starts a tree too.
+            If p_dtr_sucursal("id_sucursal") = p_int_padre OrElse (p_int_padre = 0 AndAlso p_dtt_tablaOriginal.Select("id = " & p_dtr_sucursal("id_sucursal")).Length = 0) Then
                 p_dtt_tablaNueva.ImportRow(p_dtr_sucursal)
                 s_buscarHijos(p_dtt_tablaNueva, p_dtt_tablaOriginal, p_dtr_sucursal("id"))
             End If

@@ -12,7 +12,7 @@ Public Class PestanasTerceroTest
           (800, 'PT Todo', 1, 1, 1, 1), (801, 'PT Muchas', 1, 0, 0, 0), (802, 'PT Cliente', 1, 0, 0, 0), (803, 'PT Listas', 1, 0, 0, 0);
         insert or ignore into ter_contacto (id, id_tercero, id_usuario, contacto) values (800, 800, 800, 'PT Contacto');
         insert or ignore into ter_sucursal (id, id_tercero, id_sucursal, sucursal) values (800, 800, 0, 'Sede Norte'), (801, 800, 800, 'Bodega Norte'),
-          (802, 800, 0, 'Sede Sur'), (803, 800, 801, 'Oficina Piso'), (804, 802, 0, 'Sucursal Ajena'), (864, 801, 0, 'O''Hara');
+          (802, 800, 0, 'Sede Sur'), (803, 800, 801, 'Oficina Piso'), (804, 802, 0, 'Sucursal Ajena'), (864, 801, 0, 'O''Hara'), (865, 801, 811, 'Anexo');
         insert or ignore into ter_sucursal (id, id_tercero, sucursal) with recursive n(i) as (select 810 union all select i + 1 from n where i < 863)
           select i, 801, 'Filial ' || (i - 809) from n;
         insert or ignore into cat_subtipocatalogo (id, subtipocatalogo) values (800, 'Hidráulico'), (801, 'Eléctrico');
@@ -73,6 +73,9 @@ Public Class PestanasTerceroTest
         Assert.Equal(10, Filas(b, "gri_sucursales_grd").Count)
         b.Clic("pestana$btn_buscar", Navegador.Campos("pestana$txt_sucursal", "O'Ha"))
         Assert.Equal({"O'Hara"}, Filas(b, "gri_sucursales_grd").Select(Function(f) f.Split("|"c)(0)))
+        b.Abrir("/forms/ter/ter_tercero.aspx?id=801&tab=1")
+        b.Clic("pestana$btn_buscar", Navegador.Campos("pestana$txt_sucursal", "Anexo"))   ' its parent Filial 2 doesn't match
+        Assert.Equal({".Anexo"}, Filas(b, "gri_sucursales_grd").Select(Function(f) f.Split("|"c)(0)))
     End Sub
 
     <Fact>
@@ -105,6 +108,8 @@ Public Class PestanasTerceroTest
                 ' 801 is no contact of partner 800 (nor above one); 800 is its contact.
                 Dim b = Navegar(801, 800, 1)
                 Assert.False(b.Habilitado("pestana_bti_nuevo"))
+                Assert.False(b.Habilitado("pestana_bti_editar"))
+                b.Evento("pestana$gri_sucursales$grd", "Select$0")
                 Assert.False(b.Habilitado("pestana_bti_editar"))
                 b = Navegar(800, 800, 1)
                 Assert.True(b.Habilitado("pestana_bti_nuevo"))
