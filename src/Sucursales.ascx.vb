@@ -165,9 +165,15 @@ Partial Class controles_ter_inc_sucursalSucursales
     Private Sub s_eliminar()
         If a_int_idRegistro > 0 Then
             Dim dttSucursales As DataTable = capadatos.samm_datos.ter_sucursal.f_dttter_sucursales("id_sucursal=" & a_int_idSucursal, "", "", "")
+            ' Each child's own children are appended in turn, so every level below is reached.
+            Dim intFila As Integer = 0
+            While intFila < dttSucursales.Rows.Count
+                dttSucursales.Merge(capadatos.samm_datos.ter_sucursal.f_dttter_sucursales("id_sucursal=" & dttSucursales.Rows(intFila).Item("id"), "", "", ""))
+                intFila += 1
+            End While
             If dttSucursales.Rows.Count > 0 Then
-                ' Children are deactivated one by one before the selected branch. The first
-                ' failure throws, and children already done stay deactivated.
+                ' Descendants are deactivated one by one before the selected branch. The first
+                ' failure throws, and those already done stay deactivated.
                 For Each filaSucursal As DataRow In dttSucursales.Rows
                     Dim msgTemp As String = ""
                     Dim sucursal As New capadatos.samm_datos.ter_sucursal(web.f_int_usuarioActual())

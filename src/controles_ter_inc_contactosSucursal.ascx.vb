@@ -166,8 +166,10 @@ Partial Class controles_ter_inc_contactosSucursal
         If p_int_idSucursal > 0 Then
             Dim m_int_idTercero As Integer = (New ter_sucursal(p_int_idSucursal, -1)).a_int_id_tercero
             s_mostrarControles(m_int_idTercero)
-            s_enlazarGrillaContactos()
+            ' The search goes first: it turns create-user off, and the grid's auto-selection of a
+            ' single row turns it back on.
             s_enlazarBusContactos(m_int_idTercero)
+            s_enlazarGrillaContactos()
         Else
             s_ocultarControles()
 
@@ -288,6 +290,9 @@ Partial Class controles_ter_inc_contactosSucursal
             ' The link is deactivated, not deleted.
             m_ent_contactoSucursal.a_bol_active = 0
             m_ent_contactoSucursal.f_strActivar(Nothing)
+            ' The removed row's selection goes with it.
+            grv_contacto.SelectedIndex = -1
+            a_int_idContacto = 0
             s_enlazarGrillaContactos()
         End If
     End Sub

@@ -18,14 +18,14 @@ Public Class PestanasSucursalTest
             insert or ignore into ter_sucursal (id, id_tercero, id_sucursal, sucursal, codigorecursiva) values (1011, 1000, 1010, 'PS Norte', '1010.1011'),
               (1012, 1000, 1010, 'PS Sur', '1010.1012'), (1013, 1000, 0, 'PS Otra', '1013'), (1015, 1001, 0, 'PS Sin tipo', ''), (1016, 1000, 0, 'PS Agregar', ''),
               (1017, 1000, 0, 'PS Quitar', ''), (1018, 1000, 0, 'PS Login', ''), (1004, 1000, 0, 'PS Raiz', ''), (1005, 1000, 1004, 'PS Hijo A', ''),
-              (1006, 1000, 1004, 'PS Hijo B', ''), (1007, 1000, 1005, 'PS Nieto A1', '');
+              (1006, 1000, 1004, 'PS Hijo B', ''), (1007, 1000, 1005, 'PS Nieto A1', ''), (1008, 1000, 1007, 'PS Bisnieto', '');
             insert or ignore into ter_contacto (id, id_tercero, id_usuario, contacto, direccion, telefono) values
               (1020, 1000, 0, 'PS Ana', '', ''), (1021, 1000, 1050, 'PS Beto', '', ''), (1022, 1000, 0, 'PS Carla', '', ''),
               (1023, 1000, 1051, 'PS Dario', '', ''), (1024, 1000, 0, 'PS Eva', '', ''), (1025, 1001, 0, 'PS Fede', '', ''),
               (1026, 1000, 0, 'PS Gina', 'g', '7'), (1027, 1000, 0, 'PS Hugo', 'h', '8'), (1028, 1000, 0, 'PS Ines', '', '');
             insert or ignore into ter_contacto_sucursal (id, id_contacto, id_sucursal) values (1030, 1020, 1010), (1031, 1021, 1010),
               (1032, 1023, 1010), (1033, 1024, 1012), (1034, 1025, 1015), (1035, 1026, 1014), (1036, 1027, 1014),
-              (1037, 1020, 1017), (1038, 1021, 1017), (1039, 1028, 1018);
+              (1037, 1020, 1017), (1038, 1021, 1017), (1039, 1028, 1018), (1040, 1022, 1017);
             insert or ignore into [cat_catalogo.equipo] (id, [catalogo.equipo], manejahorometro) values (1000, 'PS Modelo', 1);")
         ' Equipment 1060-1071 under PS Sede's code (newest first: 1071 heads page one), 1072 elsewhere.
         For i = 0 To 12
@@ -107,12 +107,15 @@ Public Class PestanasSucursalTest
         Assert.Equal(0L, m_sitio.Escalar("select active from ter_contacto_sucursal where id=1037"))
         Assert.Equal(1L, m_sitio.Escalar("select active from ter_contacto_sucursal where id=1038"))
         Assert.DoesNotContain("PS Ana", b.Elemento("pestana_grv_contacto").InnerText)
+        ' The deleted row's selection is gone: a second click deletes nothing.
+        b.Clic("pestana$bti_eliminar")
+        Assert.Equal(2L, m_sitio.Escalar("select count(*) from ter_contacto_sucursal where active=1 and id_sucursal=1017"))
     End Sub
 
     <Fact>
     Public Sub CrearUsuarioDesdeLaSucursal()
         Dim b = Navegador.Abierto(m_sitio, 1, "/forms/ter/ter_sucursal.aspx?id=1018")
-        b.Evento("pestana$grv_contacto", "Select$0")
+        Assert.True(b.Habilitado("pestana_btn_nuevoUsuario"))   ' its single contact is selected by itself
         b.Clic("pestana$btn_nuevoUsuario")
         Assert.NotNull(b.Elemento("popup_ctl_txt_login"))
         b.Clic("popup$ctl$imb_aceptarLogin", Navegador.Campos("popup$ctl$txt_login", "ps_ines", "popup$ctl$txt_contraseña", "Clave1",
@@ -179,7 +182,7 @@ Public Class PestanasSucursalTest
         b.Clic("pestana$btnEliminar")
         Assert.NotNull(b.Elemento("popup_btn_aceptar"))
         b.Boton("popup$btn_aceptar")
-        Assert.Equal({1L, 0L, 1L, 0L}, m_sitio.Filas("select active from ter_sucursal where id between 1004 and 1007 order by id").Select(Function(r) r("active")))
+        Assert.Equal({1L, 0L, 1L, 0L, 0L}, m_sitio.Filas("select active from ter_sucursal where id between 1004 and 1008 order by id").Select(Function(r) r("active")))
         Assert.DoesNotContain("PS Hijo A", b.Texto) : Assert.Contains("PS Hijo B", b.Texto)
     End Sub
 End Class
