@@ -81,7 +81,9 @@ Public Class controles_ter_inc_contactosInternos
         s_enlazarSucursales(Me.a_int_idContacto)
         Dim l_seg_perfil As New Seguridad
         l_seg_perfil.s_setPermisos(CInt(web.f_str_rolActual()))
-        Me.btnEliminar.Enabled = l_seg_perfil.f_bln_tienePermiso("ter_contacto", "eliminar")
+        ' The hierarchy rule of s_enlazar holds here too.
+        Dim l_bln_jerarquia As Boolean = Aplicacion.f_str_parametroGeneral("administrarContactosXJerarquia", "documentos", web.f_str_empresaActual("gen_config")) = "1" And web.f_str_rolActual() <> 1
+        Me.btnEliminar.Enabled = l_seg_perfil.f_bln_tienePermiso("ter_contacto", "eliminar") And Not (l_bln_jerarquia AndAlso Not (New Tercero).f_bol_tienePermisos(Me.a_int_idRegistro, web.f_int_usuarioActual, web.f_str_empresaActual("ter_contacto")))
         ' return false stops the postback; the edit window opens client-side with the contact id
         ' in the query.
         Me.btn_editar.OnClientClick = "javascript: popup_ventanaNuevo('ter_contacto','' ,'' ,'' ,'&id=" + CStr(Me.a_int_idContacto) + "');ocultar_bocadillo();return false;"
@@ -348,7 +350,10 @@ Public Class controles_ter_inc_contactosInternos
                 l_ter_contacto.a_str_telefono = l_seg_usuario.a_str_telefono
                 l_ter_contacto.a_str_contacto = l_seg_usuario.a_str_nombre
                 l_ter_contacto.a_str_Email = l_seg_usuario.a_str_email
-                l_ter_contacto.f_strInsertar(web.f_str_licencia(True), web.f_str_empresaActual("ter_contacto"), Nothing)
+                If l_ter_contacto.f_strInsertar(web.f_str_licencia(True), web.f_str_empresaActual("ter_contacto"), Nothing) <> "" Then
+                    Me.lbl_mensaje.Text = Resources.res_mensajes.errorGuardar
+                    Exit Sub
+                End If
                 Me.bus_usuario.ValorSeleccionado = 0
                 Me.bus_usuario.s_enlazar()
                 ' Rebinding through s_enlazar refreshes the grid and the exclusion filter, so the

@@ -26,13 +26,13 @@ Partial Class controles_ter_inc_contactosSucursalesIn
 
     Public Sub s_inicializarControles()
         Dim str_filtro As String = ""
-        ' An empty list would make "in()" invalid SQL, so the else branch filters on id_usuario -1
-        ' instead.
+        ' Narrows the search that s_enlazarBusContactos set. An empty list would make "in()"
+        ' invalid SQL, so the else branch filters on id_usuario -1 instead.
         str_filtro = Tercero.f_str_filtroUsuariosHijos(web.f_int_usuarioActual(), web.f_str_empresaActual("seg_usuario"), "Hijos")
         If str_filtro <> "" Then
-            CType(bus_contactos, samm_controles.busquedaAvanzada).a_str_filtros = " id_usuario in(" & str_filtro & ")"
+            CType(bus_contactos, samm_controles.busquedaAvanzada).a_str_filtros &= " and id_usuario in(" & str_filtro & ")"
         Else
-            CType(bus_contactos, samm_controles.busquedaAvanzada).a_str_filtros = "id_usuario= -1"
+            CType(bus_contactos, samm_controles.busquedaAvanzada).a_str_filtros &= " and id_usuario= -1"
         End If
     End Sub
 
@@ -55,13 +55,15 @@ Partial Class controles_ter_inc_contactosSucursalesIn
 
             Dim str_administrarContactoXJerarquia As String = Aplicacion.f_str_parametroGeneral("administrarContactosXJerarquia", "documentos", web.f_str_empresaActual("gen_config"))
             Dim tercero As New Tercero
-            ' Hierarchy limits apply only when the parameter is "1" and the current role is not 1.
-            ' Otherwise the search offers all of the partner's contacts.
+            ' Hierarchy limits apply only when the parameter is "1" and the current role is not 1:
+            ' the search then keeps only the contacts of the users below. Otherwise it offers all
+            ' of the partner's contacts.
             If str_administrarContactoXJerarquia = "1" And web.f_str_rolActual() <> 1 Then
 
                 If Not tercero.f_bol_tienePermisos(int_idRegistro, web.f_int_usuarioActual(), web.f_str_empresaActual("ter_contacto")) Then
                     bti_agregar.Enabled = False
                 End If
+                s_enlazarBusContactos(int_idRegistro)
                 s_inicializarControles()
             Else
                 s_enlazarBusContactos(int_idRegistro)

@@ -11,7 +11,10 @@ Public Class ContactosInternosTest
               (901, 'ci901', 'Jefe', 'j@x', '', '', 2, 0), (902, 'ci902', 'Uno', '', '', '', 2, 901), (903, 'ci903', 'Nuevo Interno', 'n@x', '700', 'Calle 9', 2, 0),
               (904, 'ci904', 'Externo', '', '', '', 3, 0), (905, 'ci905', 'Cinco', '', '', '', 2, 0), (906, 'ci906', 'Seis', '', '', '', 2, 0),
               (907, 'ci907', 'Siete', '', '', '', 2, 0), (908, 'ci908', 'Ocho', '', '', '', 2, 0), (909, 'ci909', 'Nueve', '', '', '', 2, 0),
-              (910, 'ci910', 'Diez', '', '', '', 2, 0), (912, 'ci912', 'Jefe2', '', '', '', 2, 0), (913, 'ci913', 'Trece', '', '', '', 2, 912);
+              (910, 'ci910', 'Diez', '', '', '', 2, 0), (912, 'ci912', 'Jefe2', '', '', '', 2, 0), (913, 'ci913', 'Trece', '', '', '', 2, 912),
+              (914, 'ci914', 'Borra', '', '', '', 900, 0);
+            insert or ignore into seg_perfil (id, perfil) values (900, 'CI borra');
+            insert or ignore into seg_permiso (id, id_perfil, tabla, accion) values (900, 900, 'ter_contacto', 'eliminar');
             insert or ignore into ter_tercero (id, tercero, fax) values (900, 'CI lista', ''), (901, 'CI guardar', ''), (902, 'CI agregar', 'FAX902'),
               (903, 'CI sucursal', ''), (904, 'CI sin permiso', ''), (905, 'CI contacto', ''), (906, 'CI borrar', '');
             insert or ignore into ter_sucursal (id, id_tercero, sucursal, sucursal_codigo) values (910, 900, 'Suc910', null), (911, 900, 'Suc911', null),
@@ -20,7 +23,7 @@ Public Class ContactosInternosTest
             insert or ignore into ter_contacto (id, id_tercero, id_usuario, contacto) values (920, 900, 902, 'CInt uno'), (921, 900, 904, 'CExt cuatro'),
               (922, 900, 0, 'CSin usuario'), (923, 900, 905, 'CInt cinco'), (940, 901, 906, 'CGuardar'), (945, 906, 907, 'CBorrar'),
               (950, 903, 909, 'CSuc nueve'), (951, 903, 904, 'CSuc externo'), (952, 903, 910, 'CSuc diez'), (953, 903, 0, 'CSuc sin'),
-              (954, 903, 913, 'CSuc trece'), (955, 904, 910, 'CSuc otro tercero'), (960, 905, 0, 'CDe sucursales');
+              (954, 903, 913, 'CSuc trece'), (955, 904, 910, 'CSuc otro tercero'), (956, 905, 913, 'CSuc ajeno'), (960, 905, 0, 'CDe sucursales');
             insert or ignore into ter_contacto_sucursal (id, id_contacto, id_sucursal, active) values (930, 920, 910, 1), (931, 920, 911, 0),
               (932, 940, 912, 1), (933, 950, 914, 1), (934, 951, 914, 1), (935, 960, 916, 1), (936, 960, 917, 0);")
     End Sub
@@ -87,6 +90,13 @@ Public Class ContactosInternosTest
             b.Clic("pestana$btnEliminar")
             Assert.DoesNotContain("¿Está seguro", b.Texto)
         Next
+        ' A profile that may delete, under the hierarchy without rights over the partner.
+        m_sitio.ConParametro("administrarContactosXJerarquia", "documentos", "1",
+            Sub()
+                b = Navegador.Abierto(m_sitio, 914, "/forms/ter/ter_tercero.aspx?id=900&tab=5")
+                b.Evento("pestana$grd_contacto$grd", "Select$0")
+                Assert.False(b.Habilitado("pestana_btnEliminar"))
+            End Sub)
     End Sub
 
     <Fact>
@@ -149,12 +159,16 @@ Public Class ContactosInternosTest
         b.Clic("pestana$bti_agregar")
         Assert.Equal({914L}, Sucursales(952))
         Assert.Contains("CSuc diez", b.Elemento("pestana_gri_contactos").InnerText)
-        ' Under the hierarchy: only contacts of the users below (913), and adding needs rights over the partner.
+        ' Under the hierarchy: only the partner's contacts of the users below (913, not 956 of
+        ' another partner) not yet linked, and adding needs rights over the partner.
         m_sitio.ConParametro("administrarContactosXJerarquia", "documentos", "1",
             Sub()
                 b = Navegador.Abierto(m_sitio, 912, "/forms/ter/ter_sucursal.aspx?id=914&tab=1")
                 Assert.True(b.Habilitado("pestana_bti_agregar"))
                 Assert.Equal({"954"}, Buscar(b, "bus_contactos", "CSuc"))
+                Elegir(b, "bus_contactos", 954)
+                b.Clic("pestana$bti_agregar")
+                Assert.Empty(Buscar(b, "bus_contactos", "CSuc"))
                 b = Navegador.Abierto(m_sitio, 912, "/forms/ter/ter_sucursal.aspx?id=915&tab=1")
                 Assert.False(b.Habilitado("pestana_bti_agregar"))
             End Sub)
