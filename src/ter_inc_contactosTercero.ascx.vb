@@ -318,13 +318,15 @@ Partial Class controles_ter_inc_contactosTercero
         'cargar datos 
         dtt_sucursales = samm_datos.ter_sucursal.f_dttter_sucursales("id_tercero=" & p_int_idTercero & " and id_sucursal=" & p_int_idsucursal, "", "id, sucursal", CStr(IIf(samm_logica.Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, "")))
 
-        ' When a level has more than 200 branches, only its last row is added and nothing below it
-        ' is loaded. Example: 250 rows give a single node built from row 250.
+        ' A level of more than 200 branches adds every row too, each with the levels below it, so
+        ' that saving the tree keeps their assignments.
         If Not dtt_sucursales.Rows.Count = 0 And dtt_sucursales.Rows.Count > 200 Then
-            dtr_final = dtt_sucursales.Rows(dtt_sucursales.Rows.Count - 1)
-            tnc_hijo = New TreeNode(CStr(dtr_final("sucursal")), CStr(dtr_final("id")))
-            tnc_hijo.SelectAction = TreeNodeSelectAction.None
-            p_tnc_nodos.ChildNodes.Add(tnc_hijo)
+            For Each dtr_final In dtt_sucursales.Rows
+                tnc_hijo = New TreeNode(CStr(dtr_final("sucursal")), CStr(dtr_final("id")))
+                tnc_hijo.SelectAction = TreeNodeSelectAction.None
+                p_tnc_nodos.ChildNodes.Add(tnc_hijo)
+                Me.s_crearMasSucursales(tnc_hijo, p_int_idTercero, CType(tnc_hijo.Value, Integer))
+            Next
         Else
             For Each dtr_fila In dtt_sucursales.Rows
                 tnc_suborn = New TreeNode(CStr(dtr_fila("sucursal")), CStr(dtr_fila("id")))
@@ -424,8 +426,9 @@ Partial Class controles_ter_inc_contactosTercero
 
         If grv_contacto.SelectedIndex > -1 Then
             ' And binds tighter than Or, so this holds whenever the partner is a client, whether
-            ' or not it is also a provider. Otherwise the address stays empty.
-            If obj_tercero.a_bol_esCliente = True And obj_tercero.a_bol_esProveedor = True Or obj_tercero.a_bol_esCliente = True And obj_tercero.a_bol_esProveedor = False Then
+            ' or not it is also a provider, and when it is neither, whose selection also enables
+            ' the button. Otherwise the address stays empty.
+            If obj_tercero.a_bol_esCliente = True And obj_tercero.a_bol_esProveedor = True Or obj_tercero.a_bol_esCliente = True And obj_tercero.a_bol_esProveedor = False Or obj_tercero.a_bol_esCliente = False And obj_tercero.a_bol_esProveedor = False Then
                 str_urlAplicacion = Aplicacion.f_str_sitioWeb & "/forms/general/firma.aspx?con=" & CType(grv_contacto.Rows(grv_contacto.SelectedIndex).FindControl("lbl_id"), Label).Text
             End If
 

@@ -15,7 +15,8 @@ Public Class ContactosTerceroTest
             insert or ignore into seg_usuario (id, usuario, nombre, email, id_perfil, habilitado) values (700, 'cli700', 'Beto', 'b@x.com', 3, 1),
               (701, 'staff701', 'Carla', '', 1, 1), (702, 'inhab702', 'Gina', '', 3, 0), (703, 'com703', 'Comercial', '', 2, 1);
             insert or ignore into ter_tercero (id, tercero, esCliente, esProveedor, direccion, telefono) values
-              (700, 'Cliente 700', 1, 0, 'Calle 7 # 70', '7000700'), (701, 'Proveedor 701', 0, 1, '', ''), (702, 'Mixto 702', 1, 1, '', '');
+              (700, 'Cliente 700', 1, 0, 'Calle 7 # 70', '7000700'), (701, 'Proveedor 701', 0, 1, '', ''), (702, 'Mixto 702', 1, 1, '', ''),
+              (712, 'Cadena 712', 1, 0, '', ''), (713, 'Ninguno 713', 0, 0, '', '');
             insert or ignore into ter_sucursal (id, id_tercero, id_sucursal, sucursal) values (700, 700, 0, 'Sede norte'), (701, 700, 700, 'Bodega norte'),
               (702, 700, 0, 'Sede sur');
             insert or ignore into ter_contacto (id, id_tercero, id_usuario, contacto, email, direccion, telefono) values
@@ -23,8 +24,13 @@ Public Class ContactosTerceroTest
               (702, 700, 701, 'Carla interna', '', '', ''), (703, 700, 0, 'Dario borrar', '', '', ''), (704, 700, 0, 'Elena masiva', '', 'Vieja 4', '444'),
               (705, 700, 0, 'Fabio masiva', '', 'Vieja 5', '555'), (706, 700, 702, 'Gina inhabilitada', '', '', ''),
               (707, 700, 0, 'Hugo sucursales', '', '', ''), (708, 700, 0, 'Ines guardar', '', '', ''), (711, 700, 0, 'Luis codigo', '', '', ''),
-              (709, 701, 0, 'Juan proveedor', '', '', ''), (710, 702, 0, 'Karla mixta', '', '', '');
-            insert or ignore into ter_contacto_sucursal (id, id_contacto, id_sucursal, active) values (700, 707, 701, 1), (701, 707, 702, 0), (702, 708, 700, 1);")
+              (709, 701, 0, 'Juan proveedor', '', '', ''), (710, 702, 0, 'Karla mixta', '', '', ''), (712, 712, 0, 'Mario cadena', '', '', ''),
+              (713, 713, 0, 'Nora ninguno', '', '', '');
+            insert or ignore into ter_contacto_sucursal (id, id_contacto, id_sucursal, active) values (700, 707, 701, 1), (701, 707, 702, 0), (702, 708, 700, 1),
+              (703, 712, 3000, 1), (704, 712, 3201, 1);
+            insert or ignore into ter_sucursal (id, id_tercero, id_sucursal, sucursal) with recursive n(i) as (select 3000 union all select i + 1 from n where i < 3200)
+              select i, 712, 0, 'Local ' || i from n;
+            insert or ignore into ter_sucursal (id, id_tercero, id_sucursal, sucursal) values (3201, 712, 3000, 'Kiosco 3201');")
     End Sub
 
     ''' <summary>Signs in, opens the partner's contacts tab and, when given, selects the contact's row.</summary>
@@ -80,6 +86,12 @@ Public Class ContactosTerceroTest
             {"pestana_trv_sucursales_cs_0_0", Nothing}, {"pestana_trv_sucursales_cs_0_0_0", "on"}, {"pestana_trv_sucursales_cs_0_1", "on"}})
         Dim l_activas = m_sitio.Filas("select id_sucursal from ter_contacto_sucursal where id_contacto=708 and active=1 order by id_sucursal").Select(Function(f) CLng(f("id_sucursal"))).ToList()
         Assert.Equal({701L, 702L}, l_activas)
+
+        ' 201 branches at one level: all of them and their sub-branches are shown, so saving keeps the links.
+        b = Abrir(712, 712)
+        Assert.Contains("Kiosco 3201", b.Texto)
+        b.Clic("pestana$btn_aceptar")
+        Assert.Equal(2L, m_sitio.Escalar("select count(*) from ter_contacto_sucursal where id_contacto=712 and active=1"))
     End Sub
 
     <Fact>
@@ -181,6 +193,9 @@ Public Class ContactosTerceroTest
         b.Clic("imb_guardarCodigo", l_codigo("4321", "4321"))
         Assert.Contains("Se guardó correctamente", b.Texto)
         Assert.Equal(Hash("4321"), CStr(m_sitio.Escalar("select codigoAcceso from ter_contacto where id=711")))
+        b = Abrir(713, 713)                           ' neither client nor provider
+        b.Clic("pestana$btn_CodigoAcceso")
+        Assert.Contains("/forms/general/firma.aspx?con=713", b.Texto)
     End Sub
 
     <Fact>
