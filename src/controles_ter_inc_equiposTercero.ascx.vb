@@ -90,10 +90,14 @@ Partial Class controles_ter_inc_equiposTercero
         lbl_id_catalogo_equipo.Visible = True
         lbl_id_sucursal.Visible = True
         lbl_equipo_serial.Visible = True
+        lbl_equipoPadre.Visible = True
+        lbl_subtipocatalogo.Visible = True
         txt_equipo.Visible = True
         txt_equipo_serial.Visible = True
         bus_catalogo_equipo.Visible = True
         bus_sucursal.Visible = True
+        bus_subtipocatalogo.Visible = True
+        bus_equipoPadre.Visible = True
         bus_sucursal.a_str_filtros = "id_tercero=" & a_int_idRegistro
         bus_sucursal.s_enlazar()
         bus_subtipocatalogo.s_enlazar()

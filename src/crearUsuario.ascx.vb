@@ -287,7 +287,8 @@ Partial Class controles_ter_pop_crearUsuario
                     Me.lblMensajeAct.Text = res_mensajes.usuarioNOactivoCorto
                     Exit Sub
                 End If
-
+            Else
+                Me.lblMensajeAct.Text = res_mensajes.usuarioNOactivoCorto
             End If
 
         Else

@@ -47,13 +47,13 @@ Partial Class controles_ter_pop_actualizarContactos
             str_datos = tercerosuc.a_str_Direccion + "|" + tercerosuc.a_str_telefono
         End If
         If chk_dir.Checked Then
-            str_actualizar = "[direccion]='" + str_datos.Split("|")(0).Replace("'", "''") + "'"
+            str_actualizar = "[direccion]='" + str_datos.Substring(0, str_datos.LastIndexOf("|")).Replace("'", "''") + "'"
         End If
         If chk_tel.Checked Then
             If str_actualizar <> "" Then
-                str_actualizar = str_actualizar + ",[telefono]='" + str_datos.Split("|")(1).Replace("'", "''") + "'"
+                str_actualizar = str_actualizar + ",[telefono]='" + str_datos.Substring(str_datos.LastIndexOf("|") + 1).Replace("'", "''") + "'"
             Else
-                str_actualizar = "[telefono]='" + str_datos.Split("|")(1).Replace("'", "''") + "'"
+                str_actualizar = "[telefono]='" + str_datos.Substring(str_datos.LastIndexOf("|") + 1).Replace("'", "''") + "'"
             End If
 
         End If
