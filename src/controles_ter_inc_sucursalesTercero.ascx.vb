@@ -47,8 +47,9 @@ Partial Class controles_ter_inc_sucursalesTercero
             Dim p_blb_permisoEliminar As Boolean
             Dim p_seg As New Seguridad
             p_seg.s_setPermisos(web.f_str_rolActual)
-            p_blb_permisoEliminar = p_seg.f_bln_tienePermiso("ter_sucursal", "eliminar") And f_bln_permisoComercial(a_int_idTerceroSeleccionado)
-            p_blb_permisoModificar = p_seg.f_bln_tienePermiso("ter_sucursal", "editar") And f_bln_permisoComercial(a_int_idTerceroSeleccionado)
+            Dim p_bln_permisoComercial As Boolean = f_bln_permisoComercial(a_int_idTerceroSeleccionado)
+            p_blb_permisoEliminar = p_seg.f_bln_tienePermiso("ter_sucursal", "eliminar") And p_bln_permisoComercial
+            p_blb_permisoModificar = p_seg.f_bln_tienePermiso("ter_sucursal", "editar") And p_bln_permisoComercial
 
             If p_blb_permisoModificar Then
                 bti_editar.OnClientClick = "popup_ventanaNuevo('ter_sucursal','' ,'' ,'' ,'&id=" & gri_sucursales.a_int_valorSeleccionado & "');return false;"

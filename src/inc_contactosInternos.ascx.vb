@@ -83,7 +83,7 @@ Public Class controles_ter_inc_contactosInternos
         l_seg_perfil.s_setPermisos(CInt(web.f_str_rolActual()))
         ' The hierarchy rule of s_enlazar holds here too.
         Dim l_bln_jerarquia As Boolean = Aplicacion.f_str_parametroGeneral("administrarContactosXJerarquia", "documentos", web.f_str_empresaActual("gen_config")) = "1" And web.f_str_rolActual() <> 1
-        Me.btnEliminar.Enabled = l_seg_perfil.f_bln_tienePermiso("ter_contacto", "eliminar") And Not (l_bln_jerarquia AndAlso Not (New Tercero).f_bol_tienePermisos(Me.a_int_idRegistro, web.f_int_usuarioActual, web.f_str_empresaActual("ter_contacto")))
+        Me.btnEliminar.Enabled = l_seg_perfil.f_bln_tienePermiso("ter_contacto", "eliminar") And (Not l_bln_jerarquia OrElse (New Tercero).f_bol_tienePermisos(Me.a_int_idRegistro, web.f_int_usuarioActual, web.f_str_empresaActual("ter_contacto")))
         ' return false stops the postback; the edit window opens client-side with the contact id
         ' in the query.
         Me.btn_editar.OnClientClick = "javascript: popup_ventanaNuevo('ter_contacto','' ,'' ,'' ,'&id=" + CStr(Me.a_int_idContacto) + "');ocultar_bocadillo();return false;"
