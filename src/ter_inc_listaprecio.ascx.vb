@@ -1,7 +1,7 @@
 Option Explicit On
 Imports System.Web.UI.WebControls
 Imports samm_controles
-Imports samcore
+Imports samm_logica
 
 Partial Class controles_ter_inc_listaprecio
     Inherits samm_componentes.Componente
@@ -39,18 +39,18 @@ Partial Class controles_ter_inc_listaprecio
     End Sub
 
     Private Sub s_eliminar(ByVal p_int_id As Integer)
-        Dim varter_tercero_listaprecios As New capadatos.samm_datos.ter_tercero_listaprecio(p_int_id, samm_web.web.f_int_usuarioActual)
+        Dim obj_terceroListaprecio As New capadatos.samm_datos.ter_tercero_listaprecio(p_int_id, samm_web.web.f_int_usuarioActual)
         ' The link is deactivated, not deleted.
-        varter_tercero_listaprecios.a_bol_active = False
-        varter_tercero_listaprecios.f_strActivar(Nothing)
+        obj_terceroListaprecio.a_bol_active = False
+        obj_terceroListaprecio.f_strActivar(Nothing)
         s_cargarlistas()
     End Sub
 
     Private Sub s_agregarlista()
-        Dim varter_tercero_listaprecios As New capadatos.samm_datos.ter_tercero_listaprecio(samm_web.web.f_int_usuarioActual)
-        varter_tercero_listaprecios.a_int_id_tercero = Me.a_int_idRegistro
-        varter_tercero_listaprecios.a_int_id_listaprecio = Me.bus_listaprecio.ValorSeleccionado
-        varter_tercero_listaprecios.f_strInsertar(samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual, Nothing)
+        Dim obj_terceroListaprecio As New capadatos.samm_datos.ter_tercero_listaprecio(samm_web.web.f_int_usuarioActual)
+        obj_terceroListaprecio.a_int_id_tercero = Me.a_int_idRegistro
+        obj_terceroListaprecio.a_int_id_listaprecio = Me.bus_listaprecio.ValorSeleccionado
+        obj_terceroListaprecio.f_strInsertar(samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual, Nothing)
         s_cargarlistas()
     End Sub
 
