@@ -27,7 +27,6 @@ Partial Class controles_ter_inc_contactosSucursal
     ''' accepts those postbacks.
     ''' </summary>
     Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
-        Dim imagen As GridView = Nothing
         Dim fila As Integer = 0
         Dim col As Integer
 
@@ -62,7 +61,7 @@ Partial Class controles_ter_inc_contactosSucursal
     Protected Sub btn_actuaCont_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btn_actuaCont.Click
         Dim chbx_actualizar As CheckBox
         Dim lbl_id As Label
-        Dim cadena As [String] = ""
+        Dim cadena As String = ""
         ' Builds the contact ids of checked rows. For example, contacts 12 and 40 give ",12,40",
         ' which becomes "12,40" once the leading comma is removed.
         For Each fila As GridViewRow In grv_contacto.Rows
@@ -114,30 +113,30 @@ Partial Class controles_ter_inc_contactosSucursal
         ' rows at the same index.
         s_enlazarGrillaContactos()
         a_int_idContacto = CInt(DirectCast(grv_contacto.Rows(grv_contacto.SelectedIndex).FindControl("lbl_idcontacto"), Label).Text)
-        s_eleccionarcaontacto()
+        s_seleccionarContacto()
     End Sub
     ''' <summary>
     ''' Delete follows the role's permission. Create-user is enabled only for a selected contact
     ''' whose partner is a supplier or customer, and only with toolbar permission. When no contact
     ''' is selected, create-user keeps whatever state it had.
     ''' </summary>
-    Private Sub s_eleccionarcaontacto()
-        Dim m_sgrPermisos = New Seguridad()
-        m_sgrPermisos.s_setPermisos(CInt(web.f_str_rolActual))
-        Dim m_ent_tercero As New ter_tercero((New ter_sucursal(a_int_idRegistro, -1)).a_int_id_tercero, web.f_int_usuarioActual)
+    Private Sub s_seleccionarContacto()
+        Dim l_sgrPermisos = New Seguridad()
+        l_sgrPermisos.s_setPermisos(CInt(web.f_str_rolActual))
+        Dim l_ent_tercero As New ter_tercero((New ter_sucursal(a_int_idRegistro, -1)).a_int_id_tercero, web.f_int_usuarioActual)
 
         bti_eliminar.Enabled = f_bln_validarPermiso("ter_contacto", "eliminar", True)
         If a_int_idContacto > 0 Then
 
 
-            If m_ent_tercero.a_bol_esProveedor And m_ent_tercero.a_bol_esCliente Then
-                btn_nuevoUsuario.Enabled = m_sgrPermisos.f_bol_tienePermisoEnBarraHerramientas(CInt(web.f_str_rolActual), "ter_contacto", "crearUsuario")
+            If l_ent_tercero.a_bol_esProveedor And l_ent_tercero.a_bol_esCliente Then
+                btn_nuevoUsuario.Enabled = l_sgrPermisos.f_bol_tienePermisoEnBarraHerramientas(CInt(web.f_str_rolActual), "ter_contacto", "crearUsuario")
 
-            ElseIf m_ent_tercero.a_bol_esProveedor Then
-                btn_nuevoUsuario.Enabled = m_sgrPermisos.f_bol_tienePermisoEnBarraHerramientas(CInt(web.f_str_rolActual), "ter_contacto", "crearUsuario")
+            ElseIf l_ent_tercero.a_bol_esProveedor Then
+                btn_nuevoUsuario.Enabled = l_sgrPermisos.f_bol_tienePermisoEnBarraHerramientas(CInt(web.f_str_rolActual), "ter_contacto", "crearUsuario")
 
-            ElseIf m_ent_tercero.a_bol_esCliente Then
-                btn_nuevoUsuario.Enabled = m_sgrPermisos.f_bol_tienePermisoEnBarraHerramientas(CInt(web.f_str_rolActual), "ter_contacto", "crearUsuario")
+            ElseIf l_ent_tercero.a_bol_esCliente Then
+                btn_nuevoUsuario.Enabled = l_sgrPermisos.f_bol_tienePermisoEnBarraHerramientas(CInt(web.f_str_rolActual), "ter_contacto", "crearUsuario")
 
             Else
                 btn_nuevoUsuario.Enabled = False
@@ -164,11 +163,11 @@ Partial Class controles_ter_inc_contactosSucursal
         btn_actuaCont.ToolTip = f_str_textoDesdeArchivoRecurso("res_etiquetas_ter", "actualizaContactos")
         ' A branch id of 0 or less hides the list, search and add buttons.
         If p_int_idSucursal > 0 Then
-            Dim m_int_idTercero As Integer = (New ter_sucursal(p_int_idSucursal, -1)).a_int_id_tercero
-            s_mostrarControles(m_int_idTercero)
+            Dim l_int_idTercero As Integer = (New ter_sucursal(p_int_idSucursal, -1)).a_int_id_tercero
+            s_mostrarControles(l_int_idTercero)
             ' The search goes first: it turns create-user off, and the grid's auto-selection of a
             ' single row turns it back on.
-            s_enlazarBusContactos(m_int_idTercero)
+            s_enlazarBusContactos(l_int_idTercero)
             s_enlazarGrillaContactos()
         Else
             s_ocultarControles()
@@ -176,19 +175,19 @@ Partial Class controles_ter_inc_contactosSucursal
         End If
     End Sub
     Private Sub s_enlazarGrillaContactos()
-        Dim m_dttContacto As DataTable = Nothing
+        Dim l_dttContacto As DataTable = Nothing
         ' When this check passes, the grid shows the branch's active links. If there are none, it
         ' shows every contact of the branch's partner. Otherwise it shows only active links whose
         ' contact has no user (0) or a profile-3 user.
         If Sucursal.f_bol_esComercial_esCotClientesAsociados(web.f_int_usuarioActual, web.f_str_empresaActual) = True Then
-            m_dttContacto = ter_contacto_sucursal.f_dttter_contacto_sucursales("id_sucursal=" & a_int_idRegistro & " and active = 1", "", "id,id_contacto,ter_contacto_contacto as contacto,ter_contacto_telefono as telefono,ter_contacto_fax as fax,ter_contacto_telefonomovil as telefonomovil,ter_contacto_direccion as direccion,ter_contacto_email as email,(select top 1 seg_usuario.usuario from seg_usuario where ter_contacto_id_usuario=seg_usuario.id)as seg_usuario_usuario, (select accesoactivo from ter_contacto where ter_contacto.id=id_contacto  )as 'ter_contacto_accesoactivo'", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
-            If m_dttContacto.Rows.Count <= 0 Then
-                m_dttContacto = ter_contacto_sucursal.f_dttter_contacto_sucursales("ter_contacto_id_tercero = " & (New ter_sucursal(a_int_idRegistro, -1)).a_int_id_tercero.ToString, "", "id,id_contacto,ter_contacto_contacto as contacto,ter_contacto_telefono as telefono,ter_contacto_fax as fax,ter_contacto_telefonomovil as telefonomovil,ter_contacto_direccion as direccion,ter_contacto_email as email,(select top 1 seg_usuario.usuario from seg_usuario where ter_contacto_id_usuario=seg_usuario.id)as seg_usuario_usuario, (select accesoactivo from ter_contacto where ter_contacto.id=id_contacto  )as 'ter_contacto_accesoactivo'", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
+            l_dttContacto = ter_contacto_sucursal.f_dttter_contacto_sucursales("id_sucursal=" & a_int_idRegistro & " and active = 1", "", "id,id_contacto,ter_contacto_contacto as contacto,ter_contacto_telefono as telefono,ter_contacto_fax as fax,ter_contacto_telefonomovil as telefonomovil,ter_contacto_direccion as direccion,ter_contacto_email as email,(select top 1 seg_usuario.usuario from seg_usuario where ter_contacto_id_usuario=seg_usuario.id)as seg_usuario_usuario, (select accesoactivo from ter_contacto where ter_contacto.id=id_contacto  )as 'ter_contacto_accesoactivo'", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
+            If l_dttContacto.Rows.Count <= 0 Then
+                l_dttContacto = ter_contacto_sucursal.f_dttter_contacto_sucursales("ter_contacto_id_tercero = " & (New ter_sucursal(a_int_idRegistro, -1)).a_int_id_tercero.ToString, "", "id,id_contacto,ter_contacto_contacto as contacto,ter_contacto_telefono as telefono,ter_contacto_fax as fax,ter_contacto_telefonomovil as telefonomovil,ter_contacto_direccion as direccion,ter_contacto_email as email,(select top 1 seg_usuario.usuario from seg_usuario where ter_contacto_id_usuario=seg_usuario.id)as seg_usuario_usuario, (select accesoactivo from ter_contacto where ter_contacto.id=id_contacto  )as 'ter_contacto_accesoactivo'", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
             End If
         Else
-            m_dttContacto = ter_contacto_sucursal.f_dttter_contacto_sucursales("id_sucursal=" & a_int_idRegistro & " and active=1 and (ter_contacto_id_usuario=0 or ter_contacto_id_usuario in (select id from seg_usuario where id_perfil=3 and active=1))", "", "id,id_contacto,ter_contacto_contacto as contacto,ter_contacto_telefono as telefono,ter_contacto_fax as fax,ter_contacto_telefonomovil as telefonomovil,ter_contacto_direccion as direccion,ter_contacto_email as email,(select top 1 seg_usuario.usuario from seg_usuario where ter_contacto_id_usuario=seg_usuario.id)as seg_usuario_usuario, (select accesoactivo from ter_contacto where ter_contacto.id=id_contacto  )as 'ter_contacto_accesoactivo'", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
+            l_dttContacto = ter_contacto_sucursal.f_dttter_contacto_sucursales("id_sucursal=" & a_int_idRegistro & " and active=1 and (ter_contacto_id_usuario=0 or ter_contacto_id_usuario in (select id from seg_usuario where id_perfil=3 and active=1))", "", "id,id_contacto,ter_contacto_contacto as contacto,ter_contacto_telefono as telefono,ter_contacto_fax as fax,ter_contacto_telefonomovil as telefonomovil,ter_contacto_direccion as direccion,ter_contacto_email as email,(select top 1 seg_usuario.usuario from seg_usuario where ter_contacto_id_usuario=seg_usuario.id)as seg_usuario_usuario, (select accesoactivo from ter_contacto where ter_contacto.id=id_contacto  )as 'ter_contacto_accesoactivo'", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
         End If
-        m_dttContacto.TableName = "ter_contacto"
+        l_dttContacto.TableName = "ter_contacto"
         For Each column As DataControlField In grv_contacto.Columns
             ' A header written as "resourceFile,key" is replaced by the text from that resource.
             ' Once replaced it usually has no comma, so later binds leave it alone.
@@ -197,13 +196,13 @@ Partial Class controles_ter_inc_contactosSucursal
             End If
         Next
 
-        grv_contacto.DataSource = m_dttContacto
+        grv_contacto.DataSource = l_dttContacto
         grv_contacto.DataBind()
         ' A single row is selected automatically, so its buttons are enabled without a click.
-        If m_dttContacto.Rows.Count = 1 Then
+        If l_dttContacto.Rows.Count = 1 Then
             grv_contacto.SelectedIndex = 0
-            a_int_idContacto = m_dttContacto.Rows(0)("id_contacto")
-            s_eleccionarcaontacto()
+            a_int_idContacto = l_dttContacto.Rows(0)("id_contacto")
+            s_seleccionarContacto()
         End If
     End Sub
     Private Sub s_enlazarBusContactos(ByVal p_int_idTercero As Integer)
@@ -220,40 +219,40 @@ Partial Class controles_ter_inc_contactosSucursal
     ''' an empty table gives "".
     ''' </summary>
     Private Function f_str_contactosSinAsignar(ByVal p_contacto_sucursal As DataTable) As String
-        Dim m_str_cadena As String = ""
+        Dim l_str_cadena As String = ""
         If p_contacto_sucursal.Rows.Count > 0 Then
-            m_str_cadena = " id not in (0"
-            For Each m_row As DataRow In p_contacto_sucursal.Rows
-                m_str_cadena = m_str_cadena & "," & m_row("id_contacto")
+            l_str_cadena = " id not in (0"
+            For Each l_row As DataRow In p_contacto_sucursal.Rows
+                l_str_cadena = l_str_cadena & "," & l_row("id_contacto")
             Next
-            m_str_cadena = m_str_cadena & ")"
+            l_str_cadena = l_str_cadena & ")"
 
         End If
-        Return m_str_cadena
+        Return l_str_cadena
     End Function
     ''' <summary>
     ''' Returns " and id_contacto in(0,5,9) " for ids 5 and 9, or "" when the table is empty.
     ''' </summary>
-    Private Function f_str_contactosXtercero(ByVal t_dtt_contactos As DataTable) As String
-        Dim m_str_cadena As String = ""
-        If t_dtt_contactos.Rows.Count > 0 Then
-            m_str_cadena = " and id_contacto in(0"
-            For Each m_row As DataRow In t_dtt_contactos.Rows
-                m_str_cadena = m_str_cadena & "," & m_row("id")
+    Private Function f_str_contactosXtercero(ByVal p_dtt_contactos As DataTable) As String
+        Dim l_str_cadena As String = ""
+        If p_dtt_contactos.Rows.Count > 0 Then
+            l_str_cadena = " and id_contacto in(0"
+            For Each l_row As DataRow In p_dtt_contactos.Rows
+                l_str_cadena = l_str_cadena & "," & l_row("id")
             Next
-            m_str_cadena = m_str_cadena & ") "
+            l_str_cadena = l_str_cadena & ") "
 
         End If
-        Return m_str_cadena
+        Return l_str_cadena
     End Function
     Private Sub s_asignarContacto()
         ' Nothing is inserted unless a contact was picked in the search.
         If bus_contactos.ValorSeleccionado > 0 Then
-            Dim m_ent_contactoSucursal As New ter_contacto_sucursal(web.f_int_usuarioActual)
-            m_ent_contactoSucursal.a_int_id_contacto = bus_contactos.ValorSeleccionado
-            m_ent_contactoSucursal.a_int_id_sucursal = a_int_idRegistro
-            m_ent_contactoSucursal.a_bol_active = True
-            m_ent_contactoSucursal.f_strInsertar(web.f_str_licencia(True), web.f_str_empresaActual, Nothing)
+            Dim l_ent_contactoSucursal As New ter_contacto_sucursal(web.f_int_usuarioActual)
+            l_ent_contactoSucursal.a_int_id_contacto = bus_contactos.ValorSeleccionado
+            l_ent_contactoSucursal.a_int_id_sucursal = a_int_idRegistro
+            l_ent_contactoSucursal.a_bol_active = True
+            l_ent_contactoSucursal.f_strInsertar(web.f_str_licencia(True), web.f_str_empresaActual, Nothing)
         End If
     End Sub
     Private Sub s_mostrarControles(ByVal p_int_idTercero As Integer)
@@ -286,10 +285,10 @@ Partial Class controles_ter_inc_contactosSucursal
     Public Sub s_eliminar()
 
         If grv_contacto.SelectedIndex > -1 Then
-            Dim m_ent_contactoSucursal As New ter_contacto_sucursal(CInt(DirectCast(grv_contacto.Rows(grv_contacto.SelectedIndex).FindControl("lbl_id"), Label).Text), web.f_int_usuarioActual)
+            Dim l_ent_contactoSucursal As New ter_contacto_sucursal(CInt(DirectCast(grv_contacto.Rows(grv_contacto.SelectedIndex).FindControl("lbl_id"), Label).Text), web.f_int_usuarioActual)
             ' The link is deactivated, not deleted.
-            m_ent_contactoSucursal.a_bol_active = 0
-            m_ent_contactoSucursal.f_strActivar(Nothing)
+            l_ent_contactoSucursal.a_bol_active = False
+            l_ent_contactoSucursal.f_strActivar(Nothing)
             ' The removed row's selection goes with it.
             grv_contacto.SelectedIndex = -1
             a_int_idContacto = 0
@@ -313,9 +312,9 @@ Partial Class controles_ter_inc_contactosSucursal
     End Sub
 
     Private Function f_bol_usuarioAsignado() As Boolean
-        Dim m_contacto As New ter_contacto(a_int_idContacto, web.f_int_usuarioActual)
+        Dim l_contacto As New ter_contacto(a_int_idContacto, web.f_int_usuarioActual)
 
-        If m_contacto.a_int_id_usuario > 0 Then
+        If l_contacto.a_int_id_usuario > 0 Then
             Return True
         Else
             Return False

@@ -24,10 +24,10 @@ Partial Class controles_ter_inc_sucursalesContactos
         a_int_idRegistro = p_int_idContacto
         If p_int_idContacto > 0 Then
             s_mostrarControles()
-            Dim l_ter As ter_contacto = New ter_contacto(p_int_idContacto, web.f_int_usuarioActual)
+            Dim l_ter_contacto As ter_contacto = New ter_contacto(p_int_idContacto, web.f_int_usuarioActual)
             ' The tree is built from the contact's third party before the contact's own branches
             ' are checked, because checking needs the child nodes to exist.
-            s_crearSucursales(l_ter.a_int_id_tercero)
+            s_crearSucursales(l_ter_contacto.a_int_id_tercero)
             s_enlazarSucursales(p_int_idContacto)
         Else
             s_ocultarControles()

@@ -62,7 +62,7 @@ Public Class controles_ter_inc_contactosInternos
 #End Region
 #Region "ordenar y paginar"
 
-    Sub s_ordernarGrilla(ByVal sender As Object, ByVal e As System.EventArgs) Handles grd_contacto.Ordenar
+    Sub s_ordenarGrilla(ByVal sender As Object, ByVal e As System.EventArgs) Handles grd_contacto.Ordenar
         s_estadoInicial()
     End Sub
     Sub s_paginarGrilla(ByVal sender As Object, ByVal e As System.EventArgs) Handles grd_contacto.Paginar
@@ -92,7 +92,6 @@ Public Class controles_ter_inc_contactosInternos
 #End Region
 #Region "Seleccionar contacto"
     Private Sub s_seleccionContacto()
-        Dim l_ter_terceros As New ter_tercero(Me.a_int_idRegistro, CType(web.f_int_usuarioActual(), Integer))
         Me.btn_editar.OnClientClick = "javascript: popup_ventanaNuevo('ter_contacto','' ,'' ,'' ,'&id=" + CStr(Me.a_int_idContacto) + "');ocultar_bocadillo();return false;"
         Dim l_seg_perfil As New Seguridad
         l_seg_perfil.s_setPermisos(CInt(web.f_str_rolActual()))
@@ -113,7 +112,7 @@ Public Class controles_ter_inc_contactosInternos
 #Region "metodos"
 #Region "inicializar"
     Public Sub s_inicializarControles()
-        Dim l_str_usuariosAsignables As String = Tercero.f_str_usuariosPermitidosAsignar(CType(web.f_int_usuarioActual(), Integer), web.f_str_empresaActual("gen_config"))
+        Dim l_str_usuariosAsignables As String = Tercero.f_str_usuariosPermitidosAsignar(web.f_int_usuarioActual(), web.f_str_empresaActual("gen_config"))
         Dim l_bol_esCliente As Boolean = Perfil.f_bool_esCliente(CInt(web.f_str_rolActual()), web.f_str_empresaActual)
         Dim l_bol_esProveedor As Boolean = Perfil.f_bool_esProveedor(CInt(web.f_str_rolActual()), web.f_str_empresaActual)
         Me.btn_nuevo.Enabled = Me.a_obj_seg.f_bln_tienePermiso("inc_contactosInternos", "crear")
@@ -145,7 +144,7 @@ Public Class controles_ter_inc_contactosInternos
         Me.bus_usuario.s_limpiar()
         ' Hides users already linked to this partner from the search, so the same user is not
         ' added as a contact twice.
-        Me.bus_usuario.a_str_filtroTemporal = f_srt_filtroBusquedaAvanzada(l_dtt_contacto)
+        Me.bus_usuario.a_str_filtroTemporal = f_str_filtroBusquedaAvanzada(l_dtt_contacto)
     End Sub
 #End Region
 #Region "estado inicial"
@@ -217,7 +216,7 @@ Public Class controles_ter_inc_contactosInternos
     ''' </summary>
     ''' <param name="p_dtt_contactos">dataTable</param>
     ''' <returns>filtro</returns>
-    Private Function f_srt_filtroBusquedaAvanzada(ByVal p_dtt_contactos As DataTable) As String
+    Private Function f_str_filtroBusquedaAvanzada(ByVal p_dtt_contactos As DataTable) As String
         Dim l_str_filtro As String = ""
         If p_dtt_contactos.Rows.Count > 0 Then
             ' The leading 0 keeps the list valid syntax. Linked users 5 and 9 give "id not in(0,
@@ -276,7 +275,7 @@ Public Class controles_ter_inc_contactosInternos
             ' The first time, only the root node is created, holding the partner id as its value.
             ' Its branches are loaded through TreeNodePopulate (s_enlazarNodo).
             If Me.trv_sucursales.Nodes.Count = 0 Then
-                Dim l_ntv_sucursal As New TreeNode("sucursal", "" + CStr(p_int_idTercero))
+                Dim l_ntv_sucursal As New TreeNode("sucursal", CStr(p_int_idTercero))
                 l_ntv_sucursal.SelectAction = System.Web.UI.WebControls.TreeNodeSelectAction.Expand
                 l_ntv_sucursal.PopulateOnDemand = True
                 Me.trv_sucursales.Nodes.Add(l_ntv_sucursal)
@@ -285,7 +284,7 @@ Public Class controles_ter_inc_contactosInternos
             Else
                 ' On later calls, the root's branches are rebuilt here directly from the current
                 ' partner. This keeps branches loaded for an earlier partner from showing.
-                Me.trv_sucursales.Nodes(0).Value = "" + CStr(p_int_idTercero)
+                Me.trv_sucursales.Nodes(0).Value = CStr(p_int_idTercero)
                 Me.trv_sucursales.Nodes(0).ChildNodes.Clear()
                 s_crearMasSucursales(Me.trv_sucursales.Nodes(0).ChildNodes, CInt(Me.trv_sucursales.Nodes(0).Value))
             End If
@@ -341,7 +340,7 @@ Public Class controles_ter_inc_contactosInternos
             If l_str_crearNuevoContacto <> "" AndAlso CType(l_str_crearNuevoContacto, Boolean) Then
                 Dim l_ter_tercero As New ter_tercero(Me.a_int_idRegistro, -1)
                 Dim l_seg_usuario As New seg_usuario(Me.bus_usuario.ValorSeleccionado, -1)
-                Dim l_ter_contacto As New ter_contacto(CType(web.f_int_usuarioActual(), Integer))
+                Dim l_ter_contacto As New ter_contacto(web.f_int_usuarioActual())
                 l_ter_contacto.a_int_id_tercero = Me.a_int_idRegistro
                 l_ter_contacto.a_int_id_usuario = l_seg_usuario.a_int_id
                 l_ter_contacto.a_str_Direccion = l_seg_usuario.a_str_direccion

@@ -30,15 +30,15 @@ Partial Class controles_ter_inc_contactosSucursalesIn
         ' invalid SQL, so the else branch filters on id_usuario -1 instead.
         str_filtro = Tercero.f_str_filtroUsuariosHijos(web.f_int_usuarioActual(), web.f_str_empresaActual("seg_usuario"), "Hijos")
         If str_filtro <> "" Then
-            CType(bus_contactos, samm_controles.busquedaAvanzada).a_str_filtros &= " and id_usuario in(" & str_filtro & ")"
+            bus_contactos.a_str_filtros &= " and id_usuario in(" & str_filtro & ")"
         Else
-            CType(bus_contactos, samm_controles.busquedaAvanzada).a_str_filtros &= " and id_usuario= -1"
+            bus_contactos.a_str_filtros &= " and id_usuario= -1"
         End If
     End Sub
 
 
     Public Overrides Sub s_enlazar(ByVal p_int_idSucursal As Integer)
-        Dim int_idRegistro As Integer
+        Dim int_idTercero As Integer
 
         ' Called before the grid and search are bound, because they read a_int_idRegistro rather
         ' than the parameter.
@@ -47,9 +47,9 @@ Partial Class controles_ter_inc_contactosSucursalesIn
         ' permission check.
         bti_agregar.Enabled = True
         If p_int_idSucursal > 0 Then
-            int_idRegistro = New ter_sucursal(p_int_idSucursal, -1).a_int_id_tercero()
+            int_idTercero = New ter_sucursal(p_int_idSucursal, -1).a_int_id_tercero()
 
-            s_mostrarControles(int_idRegistro)
+            s_mostrarControles(int_idTercero)
             s_enlazarGrillaContactos()
             bti_nuevo.Visible = False
 
@@ -60,13 +60,13 @@ Partial Class controles_ter_inc_contactosSucursalesIn
             ' of the partner's contacts.
             If str_administrarContactoXJerarquia = "1" And web.f_str_rolActual() <> 1 Then
 
-                If Not tercero.f_bol_tienePermisos(int_idRegistro, web.f_int_usuarioActual(), web.f_str_empresaActual("ter_contacto")) Then
+                If Not tercero.f_bol_tienePermisos(int_idTercero, web.f_int_usuarioActual(), web.f_str_empresaActual("ter_contacto")) Then
                     bti_agregar.Enabled = False
                 End If
-                s_enlazarBusContactos(int_idRegistro)
+                s_enlazarBusContactos(int_idTercero)
                 s_inicializarControles()
             Else
-                s_enlazarBusContactos(int_idRegistro)
+                s_enlazarBusContactos(int_idTercero)
             End If
         Else
             s_ocultarControles()
@@ -88,7 +88,7 @@ Partial Class controles_ter_inc_contactosSucursalesIn
     Private Sub s_enlazarBusContactos(ByVal p_int_idTercero As Integer)
         ' Leaves out contacts already actively assigned to this branch, so none can be offered
         ' twice.
-        CType(bus_contactos, samm_controles.busquedaAvanzada).a_str_filtros = "id_tercero=" & p_int_idTercero & _
+        bus_contactos.a_str_filtros = "id_tercero=" & p_int_idTercero & _
             " and (id_usuario>0 and seg_usuario_id_perfil<>3) and id not in (select id_contacto from ter_contacto_sucursal " & _
             "where active=1 and id_sucursal=" & a_int_idRegistro & ")"
         ' Clears any earlier pick; s_asignarContacto inserts nothing for values of 0 or less.
@@ -114,16 +114,16 @@ Partial Class controles_ter_inc_contactosSucursalesIn
 
     End Function
 
-    Private Function f_str_contactosXtercero(ByVal t_dtt_contactos As DataTable) As String
-        Dim dtr_c As DataRow
+    Private Function f_str_contactosXtercero(ByVal p_dtt_contactos As DataTable) As String
+        Dim dtr_contacto As DataRow
         Dim str_filtro As String = ""
 
-        If t_dtt_contactos.Rows.Count > 0 Then
+        If p_dtt_contactos.Rows.Count > 0 Then
 
             ' For example, ids 4 and 5 give " and id_contacto in(0,4,5) ".
             str_filtro = " and id_contacto in(0"
-            For Each dtr_c In t_dtt_contactos.Rows
-                str_filtro = str_filtro & "," & dtr_c.Item("id")
+            For Each dtr_contacto In p_dtt_contactos.Rows
+                str_filtro = str_filtro & "," & dtr_contacto.Item("id")
             Next
             str_filtro = str_filtro & ") "
         End If
@@ -131,14 +131,14 @@ Partial Class controles_ter_inc_contactosSucursalesIn
     End Function
 
     Private Sub s_asignarContacto()
-        Dim ter_cs As ter_contacto_sucursal
+        Dim obj_contactoSucursal As ter_contacto_sucursal
 
         If bus_contactos.ValorSeleccionado > 0 Then
-            ter_cs = New ter_contacto_sucursal(web.f_int_usuarioActual())
-            ter_cs.a_int_id_contacto = bus_contactos.ValorSeleccionado
-            ter_cs.a_int_id_sucursal = a_int_idRegistro
-            ter_cs.a_bol_active = True
-            ter_cs.f_strInsertar(web.f_str_licencia(True), web.f_str_empresaActual(), Nothing)
+            obj_contactoSucursal = New ter_contacto_sucursal(web.f_int_usuarioActual())
+            obj_contactoSucursal.a_int_id_contacto = bus_contactos.ValorSeleccionado
+            obj_contactoSucursal.a_int_id_sucursal = a_int_idRegistro
+            obj_contactoSucursal.a_bol_active = True
+            obj_contactoSucursal.f_strInsertar(web.f_str_licencia(True), web.f_str_empresaActual(), Nothing)
         End If
     End Sub
 

@@ -24,7 +24,6 @@ Partial Class controles_ter_inc_contactosTercero
 
         Dim lin_fila As Integer
         Dim lin_columna As Integer
-        Dim grv_contactos As GridView
         For lin_fila = 0 To grv_contacto.Rows.Count - 1
             For lin_columna = 1 To grv_contacto.Columns.Count - 1
                 ' Postback references registered for event validation can only be created during
@@ -126,8 +125,7 @@ Partial Class controles_ter_inc_contactosTercero
 
     Public Sub s_enlazarGrilla()
 
-        Dim dtt_contactified As DataTable
-        Dim str_whereEmpresa As String = ""
+        Dim dtt_contactos As DataTable
         For Each cam_leer As DataControlField In grv_contacto.Columns
             ' Headers written as "file,key", for example "res_etiquetas_ter,actualizaContactos",
             ' are replaced by the text from that resource file.
@@ -137,10 +135,10 @@ Partial Class controles_ter_inc_contactosTercero
         Next
 
         'cargar datos 
-        dtt_contactified = samm_datos.ter_contacto.f_dttter_contactos("(seg_usuario_id_perfil in (select id from [seg_perfil] where paraCliente=1 or paraProveedor=1)or id_usuario=0)" & " and id_tercero=" & Me.a_int_idRegistro, "", "id,id_usuario,contacto,cargo +'('+ter_cargoContacto_cargoContacto +')' as 'ter_cargocontacto_cargocontacto' ,telefono,fax,email,direccion,telefonomovil,seg_usuario_usuario,accesoactivo as 'ter_contacto_accesoactivo'", web.f_str_empresaActual("ter_contacto"))
+        dtt_contactos = samm_datos.ter_contacto.f_dttter_contactos("(seg_usuario_id_perfil in (select id from [seg_perfil] where paraCliente=1 or paraProveedor=1)or id_usuario=0)" & " and id_tercero=" & Me.a_int_idRegistro, "", "id,id_usuario,contacto,cargo +'('+ter_cargoContacto_cargoContacto +')' as 'ter_cargocontacto_cargocontacto' ,telefono,fax,email,direccion,telefonomovil,seg_usuario_usuario,accesoactivo as 'ter_contacto_accesoactivo'", web.f_str_empresaActual("ter_contacto"))
 
         'enlazar datos a la grilla
-        Me.grv_contacto.DataSource = dtt_contactified
+        Me.grv_contacto.DataSource = dtt_contactos
         ' The rows are this partner's contacts whose user has a client or provider profile, plus
         ' contacts with no user (id_usuario=0).
         grv_contacto.DataBind()
@@ -312,27 +310,25 @@ Partial Class controles_ter_inc_contactosTercero
     Public Sub s_crearMasSucursales(ByVal p_tnc_nodos As TreeNode, ByVal p_int_idTercero As Integer, ByVal p_int_idsucursal As Integer)
         Dim dtr_fila As DataRow
         Dim dtt_sucursales As DataTable
-        Dim dtr_final As DataRow
         Dim tnc_hijo As TreeNode
-        Dim tnc_suborn As TreeNode
         'cargar datos 
         dtt_sucursales = samm_datos.ter_sucursal.f_dttter_sucursales("id_tercero=" & p_int_idTercero & " and id_sucursal=" & p_int_idsucursal, "", "id, sucursal", CStr(IIf(samm_logica.Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, "")))
 
         ' A level of more than 200 branches adds every row too, each with the levels below it, so
         ' that saving the tree keeps their assignments.
         If Not dtt_sucursales.Rows.Count = 0 And dtt_sucursales.Rows.Count > 200 Then
-            For Each dtr_final In dtt_sucursales.Rows
-                tnc_hijo = New TreeNode(CStr(dtr_final("sucursal")), CStr(dtr_final("id")))
+            For Each dtr_fila In dtt_sucursales.Rows
+                tnc_hijo = New TreeNode(CStr(dtr_fila("sucursal")), CStr(dtr_fila("id")))
                 tnc_hijo.SelectAction = TreeNodeSelectAction.None
                 p_tnc_nodos.ChildNodes.Add(tnc_hijo)
                 Me.s_crearMasSucursales(tnc_hijo, p_int_idTercero, CType(tnc_hijo.Value, Integer))
             Next
         Else
             For Each dtr_fila In dtt_sucursales.Rows
-                tnc_suborn = New TreeNode(CStr(dtr_fila("sucursal")), CStr(dtr_fila("id")))
-                tnc_suborn.SelectAction = TreeNodeSelectAction.None
-                p_tnc_nodos.ChildNodes.Add(tnc_suborn)
-                Me.s_crearMasSucursales(tnc_suborn, p_int_idTercero, CType(tnc_suborn.Value, Integer))
+                tnc_hijo = New TreeNode(CStr(dtr_fila("sucursal")), CStr(dtr_fila("id")))
+                tnc_hijo.SelectAction = TreeNodeSelectAction.None
+                p_tnc_nodos.ChildNodes.Add(tnc_hijo)
+                Me.s_crearMasSucursales(tnc_hijo, p_int_idTercero, CType(tnc_hijo.Value, Integer))
 
             Next
         End If
