@@ -32,8 +32,8 @@ Partial Public Class controles_ter_inc_resumenTercero
     Private Sub s_enlazarGrillaCliente()
         Dim dtt_resumenTercero As DataTable = ter_tercero.f_dtt_resumenCliente(a_int_idRegistro, f_int_mesesAnteriores, IIf(Aplicacion.f_bol_tablaMultiempresa("ter_tercero"), f_str_empresaActual, ""))
         Dim dtt_cotizaciones As DataTable = doc_documento_cotizacion.f_dttdoc_documento_cotizaciones("doc_documento_cotizacion_id_tercero_cliente = " & a_int_idRegistro & "and active = 1", "", "id", "")
-        Dim dtt_solicitudes As DataView = New DataView(doc_documento_solicitud.f_dttdoc_documento_solicitudes("doc_documento_solicitud_id_tercero_cliente = " & a_int_idRegistro & "and active = 1", "", "id,doc_documento_solicitud_doc_estadotipodocumento_estadotipodocumento_codigo", ""))
-        Dim dtt_OTs As DataView = New DataView(doc_documento_ot.f_dttdoc_documento_otes("doc_documento_ot_id_tercero_cliente = " & a_int_idRegistro & "and active = 1", "", "id,doc_documento_ot_doc_estadotipodocumento_estadotipodocumento_codigo", ""))
+        Dim dtv_solicitudes As DataView = New DataView(doc_documento_solicitud.f_dttdoc_documento_solicitudes("doc_documento_solicitud_id_tercero_cliente = " & a_int_idRegistro & "and active = 1", "", "id,doc_documento_solicitud_doc_estadotipodocumento_estadotipodocumento_codigo", ""))
+        Dim dtv_OTs As DataView = New DataView(doc_documento_ot.f_dttdoc_documento_otes("doc_documento_ot_id_tercero_cliente = " & a_int_idRegistro & "and active = 1", "", "id,doc_documento_ot_doc_estadotipodocumento_estadotipodocumento_codigo", ""))
         Dim str_valor As String
 
         s_establecerTextoRecurso(dtt_resumenTercero, "terceroCliente")
@@ -47,17 +47,17 @@ Partial Public Class controles_ter_inc_resumenTercero
         For Each drw As DataRow In dtt_resumenTercero.Rows
             drw("dato1") = drw("dato")
         Next
-        If dtt_solicitudes.ToTable.Rows.Count > 0 Then
+        If dtv_solicitudes.ToTable.Rows.Count > 0 Then
             str_valor = dtt_resumenTercero.Rows(5).Item("dato").ToString
             dtt_resumenTercero.Rows(5).Item("dato1") = str_valor.Split("/")(0)
             If str_valor.Split("/").Length > 1 Then
                 dtt_resumenTercero.Rows(5).Item("dato2") = str_valor.Split("/")(1)
             End If
             dtt_resumenTercero.Rows(5).Item("separador") = "/"
-            If dtt_solicitudes.ToTable.Rows.Count > 0 Then
+            If dtv_solicitudes.ToTable.Rows.Count > 0 Then
                 dtt_resumenTercero.Rows(5).Item("link") = "~/forms/doc/doc_documento_solicitud.aspx?qry=doc_documento_solicitud_doc_estadotipodocumento_estadotipodocumento_codigo <>'CER' and doc_documento_solicitud_doc_estadotipodocumento_estadotipodocumento_codigo <>'CAN' and doc_documento_solicitud_id_tercero_cliente=" & a_int_idRegistro
             End If
-            dtt_solicitudes.RowFilter = ""
+            dtv_solicitudes.RowFilter = ""
             dtt_resumenTercero.Rows(5).Item("link2") = "~/forms/doc/doc_documento_solicitud.aspx?qry=doc_documento_solicitud_id_tercero_cliente=" & a_int_idRegistro
         Else
             str_valor = dtt_resumenTercero.Rows(5).Item("dato").ToString
@@ -67,17 +67,17 @@ Partial Public Class controles_ter_inc_resumenTercero
             End If
             dtt_resumenTercero.Rows(5).Item("separador") = "/"
         End If
-        If dtt_OTs.ToTable.Rows.Count > 0 Then
+        If dtv_OTs.ToTable.Rows.Count > 0 Then
             str_valor = dtt_resumenTercero.Rows(6).Item("dato").ToString
             dtt_resumenTercero.Rows(6).Item("dato1") = str_valor.Split("/")(0)
             If str_valor.Split("/").Length > 1 Then
                 dtt_resumenTercero.Rows(6).Item("dato2") = str_valor.Split("/")(1)
             End If
             dtt_resumenTercero.Rows(6).Item("separador") = "/"
-            If dtt_OTs.ToTable.Rows.Count > 0 Then
+            If dtv_OTs.ToTable.Rows.Count > 0 Then
                 dtt_resumenTercero.Rows(6).Item("link") = "~/forms/doc/doc_documento_ot.aspx?qry=doc_documento_ot_doc_estadotipodocumento_estadotipodocumento_codigo <>'CER' and doc_documento_ot_doc_estadotipodocumento_estadotipodocumento_codigo <>'CAN' and doc_documento_ot_id_tercero_cliente=" & a_int_idRegistro
             End If
-            dtt_OTs.RowFilter = ""
+            dtv_OTs.RowFilter = ""
             dtt_resumenTercero.Rows(6).Item("link2") = "~/forms/doc/doc_documento_ot.aspx?qry=doc_documento_ot_id_tercero_cliente=" & a_int_idRegistro
         Else
             str_valor = dtt_resumenTercero.Rows(6).Item("dato").ToString

@@ -43,20 +43,20 @@ Partial Class controles_ter_inc_sucursalesTercero
         btnEliminar.Enabled = False
         If a_int_idRegistro > 0 Then
 
-            Dim p_blb_permisoModificar As Boolean
-            Dim p_blb_permisoEliminar As Boolean
-            Dim p_seg As New Seguridad
-            p_seg.s_setPermisos(web.f_str_rolActual)
-            Dim p_bln_permisoComercial As Boolean = f_bln_permisoComercial(a_int_idTerceroSeleccionado)
-            p_blb_permisoEliminar = p_seg.f_bln_tienePermiso("ter_sucursal", "eliminar") And p_bln_permisoComercial
-            p_blb_permisoModificar = p_seg.f_bln_tienePermiso("ter_sucursal", "editar") And p_bln_permisoComercial
+            Dim l_bln_permisoModificar As Boolean
+            Dim l_bln_permisoEliminar As Boolean
+            Dim l_seg As New Seguridad
+            l_seg.s_setPermisos(web.f_str_rolActual)
+            Dim l_bln_permisoComercial As Boolean = f_bln_permisoComercial(a_int_idTerceroSeleccionado)
+            l_bln_permisoEliminar = l_seg.f_bln_tienePermiso("ter_sucursal", "eliminar") And l_bln_permisoComercial
+            l_bln_permisoModificar = l_seg.f_bln_tienePermiso("ter_sucursal", "editar") And l_bln_permisoComercial
 
-            If p_blb_permisoModificar Then
+            If l_bln_permisoModificar Then
                 bti_editar.OnClientClick = "popup_ventanaNuevo('ter_sucursal','' ,'' ,'' ,'&id=" & gri_sucursales.a_int_valorSeleccionado & "');return false;"
                 bti_editar.Enabled = True
             End If
 
-            If p_blb_permisoEliminar Then
+            If l_bln_permisoEliminar Then
                 btnEliminar.Enabled = True
             End If
         End If
@@ -100,9 +100,9 @@ Partial Class controles_ter_inc_sucursalesTercero
     Public Overrides Sub s_enlazar(ByVal p_int_idTercero As Integer)
         btnEliminar.Enabled = False
         MyBase.s_enlazar(p_int_idTercero)
-        Dim p_blnPermiso As Boolean = f_bln_permisoComercial(p_int_idTercero)
-        bti_nuevo.Enabled = p_blnPermiso And a_obj_seg.f_bln_tienePermiso("ter_sucursal", "crear")
-        bti_editar.Enabled = p_blnPermiso And a_obj_seg.f_bln_tienePermiso("ter_sucursal", "editar")
+        Dim l_bln_permiso As Boolean = f_bln_permisoComercial(p_int_idTercero)
+        bti_nuevo.Enabled = l_bln_permiso And a_obj_seg.f_bln_tienePermiso("ter_sucursal", "crear")
+        bti_editar.Enabled = l_bln_permiso And a_obj_seg.f_bln_tienePermiso("ter_sucursal", "editar")
 
         If p_int_idTercero > 0 Then
             Me.a_int_idTerceroSeleccionado = p_int_idTercero
@@ -125,12 +125,12 @@ Partial Class controles_ter_inc_sucursalesTercero
 
     Private Function f_bln_permisoComercial(ByVal p_int_idTercero As Integer) As Boolean
         Dim r_bln_permiso As Boolean
-        Dim p_str_administrarContactosXJerarquia As String
-        p_str_administrarContactosXJerarquia = Aplicacion.f_str_parametroGeneral("administrarContactosXJerarquia", "documentos", web.f_str_empresaActual("gen_config"))
+        Dim l_str_administrarContactosXJerarquia As String
+        l_str_administrarContactosXJerarquia = Aplicacion.f_str_parametroGeneral("administrarContactosXJerarquia", "documentos", web.f_str_empresaActual("gen_config"))
 
-        If p_str_administrarContactosXJerarquia = "1" And web.f_str_rolActual <> 1 Then
-            Dim p_ter As New Tercero
-            If Not p_ter.f_bol_tienePermisos(p_int_idTercero, web.f_int_usuarioActual, web.f_str_empresaActual("ter_contacto")) Then
+        If l_str_administrarContactosXJerarquia = "1" And web.f_str_rolActual <> 1 Then
+            Dim l_ter As New Tercero
+            If Not l_ter.f_bol_tienePermisos(p_int_idTercero, web.f_int_usuarioActual, web.f_str_empresaActual("ter_contacto")) Then
                 r_bln_permiso = False
             Else
                 r_bln_permiso = True
@@ -142,10 +142,10 @@ Partial Class controles_ter_inc_sucursalesTercero
     End Function
 
     Private Sub s_enlazarGrilla(Optional ByVal p_str_filtro As String = "")
-        Dim p_dtt_datosOriginal As DataTable
-        Dim p_dtt_datosOrdenados As DataTable
-        Dim p_dtt_res As DataTable
-        Dim p_str_hijos As String = ""
+        Dim l_dtt_datosOriginal As DataTable
+        Dim l_dtt_datosOrdenados As DataTable
+        Dim l_dtt_res As DataTable
+        Dim l_str_hijos As String = ""
         'Los terceros comerciales solo pueden ver sus sucursales.
         If Sucursal.f_bol_esComercial_esCotClientesAsociados(web.f_int_usuarioActual, web.f_str_empresaActual) Then
             Dim dtt_sucursales As DataTable = samm_datos.ter_contacto_sucursal.f_dttter_contacto_sucursales("ter_sucursal_id_tercero = " & Me.a_int_idTerceroSeleccionado & " and active = 1 and ter_contacto_id_usuario = " & web.f_int_usuarioActual, "id_sucursal", "distinct id_sucursal", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
@@ -153,64 +153,63 @@ Partial Class controles_ter_inc_sucursalesTercero
                 dtt_sucursales = samm_datos.ter_contacto_sucursal.f_dttter_contacto_sucursales("ter_sucursal_id_tercero = " & Me.a_int_idTerceroSeleccionado & " and ter_contacto_id_usuario = " & web.f_int_usuarioActual, "id_sucursal", "distinct id_sucursal", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
             End If
             If dtt_sucursales.Rows.Count <> 0 Then
-                For Each p_dtr_sucursal As DataRow In dtt_sucursales.Rows
-                    p_str_hijos &= "," & p_dtr_sucursal("id_sucursal")
+                For Each l_dtr_sucursal As DataRow In dtt_sucursales.Rows
+                    l_str_hijos &= "," & l_dtr_sucursal("id_sucursal")
                 Next
-                p_str_hijos = " and id in (" & p_str_hijos.Substring(1) & ")"
+                l_str_hijos = " and id in (" & l_str_hijos.Substring(1) & ")"
             Else
-                p_str_hijos = " and active = 0"
+                l_str_hijos = " and active = 0"
             End If
         End If
 
-        p_dtt_datosOriginal = samm_datos.ter_sucursal.f_dttter_sucursales("id_tercero=" & Me.a_int_idTerceroSeleccionado & p_str_filtro & p_str_hijos, " id ASC ", Aplicacion.f_str_topBusquedas("id_tercero=" & Me.a_int_idTerceroSeleccionado, gri_sucursales.s_obtenerNumeroRegistros()) & "id,sucursal,sucursal_codigo,gen_zona_zona,seg_usuario_asesor_usuario,seg_usuario_tecnico_usuario,contacto,telefono,fax,Email,direccion,id_sucursal", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
-        p_dtt_res = samm_datos.ter_sucursal.f_dttter_sucursales("id_tercero=" & Me.a_int_idTerceroSeleccionado & p_str_filtro & p_str_hijos, " id ASC ", "id_sucursal,id,sucursal,sucursal_codigo,gen_zona_zona,seg_usuario_asesor_usuario,seg_usuario_tecnico_usuario,contacto,telefono,fax,Email,direccion", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
+        l_dtt_datosOriginal = samm_datos.ter_sucursal.f_dttter_sucursales("id_tercero=" & Me.a_int_idTerceroSeleccionado & p_str_filtro & l_str_hijos, " id ASC ", Aplicacion.f_str_topBusquedas("id_tercero=" & Me.a_int_idTerceroSeleccionado, gri_sucursales.s_obtenerNumeroRegistros()) & "id,sucursal,sucursal_codigo,gen_zona_zona,seg_usuario_asesor_usuario,seg_usuario_tecnico_usuario,contacto,telefono,fax,Email,direccion,id_sucursal", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
+        l_dtt_res = samm_datos.ter_sucursal.f_dttter_sucursales("id_tercero=" & Me.a_int_idTerceroSeleccionado & p_str_filtro & l_str_hijos, " id ASC ", "id_sucursal,id,sucursal,sucursal_codigo,gen_zona_zona,seg_usuario_asesor_usuario,seg_usuario_tecnico_usuario,contacto,telefono,fax,Email,direccion", IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), web.f_str_empresaActual, ""))
 
-        For Each p_dtr_sucursal As DataRow In p_dtt_datosOriginal.Rows
-            If p_dtr_sucursal("id_sucursal") > 0 Then
-                p_dtr_sucursal("sucursal") = New String("."c, s_tabularHijos(p_dtt_datosOriginal, p_dtr_sucursal)) & p_dtr_sucursal("sucursal")
+        For Each l_dtr_sucursal As DataRow In l_dtt_datosOriginal.Rows
+            If l_dtr_sucursal("id_sucursal") > 0 Then
+                l_dtr_sucursal("sucursal") = New String("."c, f_int_tabularHijos(l_dtt_datosOriginal, l_dtr_sucursal)) & l_dtr_sucursal("sucursal")
             End If
         Next
-        p_dtt_datosOrdenados = p_dtt_datosOriginal.Clone
-        s_buscarHijos(p_dtt_datosOrdenados, p_dtt_datosOriginal, 0)
+        l_dtt_datosOrdenados = l_dtt_datosOriginal.Clone
+        s_buscarHijos(l_dtt_datosOrdenados, l_dtt_datosOriginal, 0)
 
         'Valida numero de equipos
-        p_dtt_datosOriginal = p_dtt_datosOrdenados
-        p_dtt_datosOriginal.Columns.Add("ter_sucursal_numero_equipos")
-        For Each p_dtr_sucursal As DataRow In p_dtt_datosOriginal.Rows
-            p_dtr_sucursal("ter_sucursal_numero_equipos") = f_int_numeroEquipos(CType(p_dtr_sucursal("id"), Integer))
+        l_dtt_datosOriginal = l_dtt_datosOrdenados
+        l_dtt_datosOriginal.Columns.Add("ter_sucursal_numero_equipos")
+        For Each l_dtr_sucursal As DataRow In l_dtt_datosOriginal.Rows
+            l_dtr_sucursal("ter_sucursal_numero_equipos") = f_int_numeroEquipos(CType(l_dtr_sucursal("id"), Integer))
         Next
         btnEliminar.Enabled = False
-        If p_dtt_datosOriginal IsNot Nothing Then
-            a_int_registrosResGrilla = p_dtt_res.Rows.Count
+        If l_dtt_datosOriginal IsNot Nothing Then
+            a_int_registrosResGrilla = l_dtt_res.Rows.Count
         Else
             a_int_registrosResGrilla = 0
         End If
-        gri_sucursales.s_enlazar(p_dtt_datosOriginal, False)
+        gri_sucursales.s_enlazar(l_dtt_datosOriginal, False)
         s_mostrarFiltro()
         gri_sucursales.a_str_columnasTextoCompleto = "sucursal"
     End Sub
 
-    Private Function s_tabularHijos(ByRef p_dtt_tabla As DataTable, ByRef p_dtr_fila As DataRow) As Integer
-        Dim p_int_tabs As Integer = 1
-        Dim p_str_sucursal As String = p_dtr_fila("sucursal")
-        Dim p_str_select As String
-        Dim p_dtr_filas() As DataRow
-        p_str_select = "id = " & p_dtr_fila("id_sucursal")
-        p_dtr_filas = p_dtt_tabla.Select(p_str_select)
-        If p_dtr_filas.Length() > 0 Then
-            If p_dtr_filas(0)("id_sucursal") > 0 And p_dtr_filas(0)("id") > 0 Then
-                p_int_tabs += s_tabularHijos(p_dtt_tabla, p_dtr_filas(0))
+    Private Function f_int_tabularHijos(ByRef p_dtt_tabla As DataTable, ByRef p_dtr_fila As DataRow) As Integer
+        Dim l_int_tabs As Integer = 1
+        Dim l_str_select As String
+        Dim l_dtr_filas() As DataRow
+        l_str_select = "id = " & p_dtr_fila("id_sucursal")
+        l_dtr_filas = p_dtt_tabla.Select(l_str_select)
+        If l_dtr_filas.Length() > 0 Then
+            If l_dtr_filas(0)("id_sucursal") > 0 And l_dtr_filas(0)("id") > 0 Then
+                l_int_tabs += f_int_tabularHijos(p_dtt_tabla, l_dtr_filas(0))
             End If
         End If
-        Return p_int_tabs
+        Return l_int_tabs
     End Function
 
     Private Sub s_buscarHijos(ByRef p_dtt_tablaNueva As DataTable, ByVal p_dtt_tablaOriginal As DataTable, ByVal p_int_padre As Integer)
-        For Each p_dtr_sucursal As DataRow In p_dtt_tablaOriginal.Rows
+        For Each l_dtr_sucursal As DataRow In p_dtt_tablaOriginal.Rows
             ' At the top, a row whose parent is not among the rows (filtered out) starts a tree too.
-            If p_dtr_sucursal("id_sucursal") = p_int_padre OrElse (p_int_padre = 0 AndAlso p_dtt_tablaOriginal.Select("id = " & p_dtr_sucursal("id_sucursal")).Length = 0) Then
-                p_dtt_tablaNueva.ImportRow(p_dtr_sucursal)
-                s_buscarHijos(p_dtt_tablaNueva, p_dtt_tablaOriginal, p_dtr_sucursal("id"))
+            If l_dtr_sucursal("id_sucursal") = p_int_padre OrElse (p_int_padre = 0 AndAlso p_dtt_tablaOriginal.Select("id = " & l_dtr_sucursal("id_sucursal")).Length = 0) Then
+                p_dtt_tablaNueva.ImportRow(l_dtr_sucursal)
+                s_buscarHijos(p_dtt_tablaNueva, p_dtt_tablaOriginal, l_dtr_sucursal("id"))
             End If
         Next
     End Sub
@@ -219,15 +218,15 @@ Partial Class controles_ter_inc_sucursalesTercero
     ''' Retorna el número de equipos activos asociados a la sucursal
     ''' </summary>
     Public Function f_int_numeroEquipos(ByVal p_int_idsucursal As Integer) As Integer
-        Dim p_dtt_cantidad As DataTable
-        Dim p_int_res As Integer
-        p_dtt_cantidad = samm_datos.equ_equipo.f_dttequ_equipos("id_sucursal=" & p_int_idsucursal, "1", "count(id) as cantidad", web.f_str_empresaActual("equ_equipo"))
-        If p_dtt_cantidad.Rows.Count > 0 Then
-            p_int_res = p_dtt_cantidad.Rows(0)("cantidad")
+        Dim l_dtt_cantidad As DataTable
+        Dim l_int_res As Integer
+        l_dtt_cantidad = samm_datos.equ_equipo.f_dttequ_equipos("id_sucursal=" & p_int_idsucursal, "1", "count(id) as cantidad", web.f_str_empresaActual("equ_equipo"))
+        If l_dtt_cantidad.Rows.Count > 0 Then
+            l_int_res = l_dtt_cantidad.Rows(0)("cantidad")
         Else
-            p_int_res = 0
+            l_int_res = 0
         End If
-        Return p_int_res
+        Return l_int_res
     End Function
 
     Private Sub s_estadoInicial()
@@ -237,14 +236,14 @@ Partial Class controles_ter_inc_sucursalesTercero
 
     Private Sub s_eliminar()
         If Me.a_int_idRegistro > 0 Then
-            Dim p_ter_suc As samm_datos.ter_sucursal
-            Dim p_str_resTransaccion As String = ""
-            p_ter_suc = New samm_datos.ter_sucursal(web.f_int_usuarioActual)
-            p_ter_suc.a_int_id = Me.a_int_idRegistro
-            p_ter_suc.a_bol_active = False
-            p_str_resTransaccion = p_ter_suc.f_strActivar(Nothing)
-            If p_str_resTransaccion <> "" Then
-                Throw New Exception(p_str_resTransaccion)
+            Dim l_ter_suc As samm_datos.ter_sucursal
+            Dim l_str_resTransaccion As String = ""
+            l_ter_suc = New samm_datos.ter_sucursal(web.f_int_usuarioActual)
+            l_ter_suc.a_int_id = Me.a_int_idRegistro
+            l_ter_suc.a_bol_active = False
+            l_str_resTransaccion = l_ter_suc.f_strActivar(Nothing)
+            If l_str_resTransaccion <> "" Then
+                Throw New Exception(l_str_resTransaccion)
             End If
             s_estadoInicial()
         End If

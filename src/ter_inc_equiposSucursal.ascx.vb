@@ -29,7 +29,6 @@ Partial Class controles_ter_inc_equiposSucursal
             If chkzona.Checked Then loc_equ.a_int_id_zona = loc_suc.a_int_id_zona
 
             loc_equ.f_strActualizar()
-            loc_equ = Nothing
         Next
         ' Rebinding rebuilds the rows with cleared checkboxes, so the stored selection is
         ' reapplied afterwards.
@@ -282,9 +281,7 @@ Partial Class controles_ter_inc_equiposSucursal
     Private Sub s_preseleccionar()
         Dim loc_lbl_idEquipo As Label
         Dim loc_chb_seleccion As CheckBox
-        Dim loc_arr_idEquipos As ArrayList = Nothing
         If Not a_arr_idcheck Is Nothing AndAlso a_arr_idcheck.Count > 0 Then
-            loc_arr_idEquipos = New ArrayList
             For Each loc_grv_parte As GridViewRow In grd_equiposSucursal.Rows
                 loc_chb_seleccion = loc_grv_parte.FindControl("chb_seleccionar")
                 loc_lbl_idEquipo = loc_grv_parte.FindControl("lbl_id")
