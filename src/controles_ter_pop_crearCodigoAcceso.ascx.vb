@@ -14,7 +14,6 @@ Partial Public Class controles_ter_pop_crearCodigoAcceso
     Public Overrides Sub s_establecerParametro(ByVal p_str As String)
         MyBase.s_establecerParametro(p_str)
         a_int_idRegistro = p_str.Split(",")(0)
-        Dim dtt_terceroContacto As DataTable = ter_contacto.f_dttter_contactos("id=" & a_int_idRegistro, "", "id", f_str_empresaActual("ter_contacto"))
         lbl_confirmarContraseña.Text = f_str_textoDesdeArchivoRecurso("res_etiquetas_seg", "confirmarContraseña")
         lbl_contraseña.Text = f_str_textoDesdeArchivoRecurso("res_etiquetas_ter", "ter_contacto_contrasena")
         lbl_confirmarContraseña.Text = f_str_textoDesdeArchivoRecurso("res_etiquetas_ter", "ter_contacto_confirmarContrasena")

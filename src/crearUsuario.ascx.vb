@@ -7,9 +7,6 @@ Imports Resources
 Imports System.Web.UI.WebControls
 Imports Microsoft.Practices.EnterpriseLibrary.Security.Cryptography
 ''' <summary>
-''' Namespace que contiene los componentes de la aplicación
-''' </summary>
-''' <summary>
 ''' Clase para crear o editar un usuario desde un control popup
 ''' </summary>
 Partial Class controles_ter_pop_crearUsuario
@@ -48,7 +45,7 @@ Partial Class controles_ter_pop_crearUsuario
 
         Dim dtt_contacto As DataTable = samm_datos.ter_contacto.f_dttter_contactos("id=" & a_int_idRegistro, "", "id,id_usuario ,seg_usuario_usuario", web.f_str_empresaActual("ter_contacto"))
         'LOGIN
-        If Me.f_bol_existeLogin(IIf(dtt_contacto.Rows(0).Item("seg_usuario_usuario").ToString <> "", dtt_contacto.Rows(0).Item("seg_usuario_usuario").ToString, "")) Then
+        If Me.f_bol_existeLogin(dtt_contacto.Rows(0).Item("seg_usuario_usuario").ToString) Then
             s_cargarDatosExistentes(CInt(dtt_contacto.Rows(0).Item("id_usuario").ToString))
         Else
             '*** Etiquetas estáticas
@@ -81,7 +78,6 @@ Partial Class controles_ter_pop_crearUsuario
         Dim str_filtro As String = ""
         dtt_contactos = samm_datos.ter_contacto.f_dttter_contactos("id = " & a_int_idRegistro & " and active = 1 ", "", "id_tercero", web.f_str_empresaActual)
 
-        int_tercero = 0
         int_tercero = dtt_contactos.Rows(0).Item("id_tercero")
         dtt_perfilTerceros = samm_datos.seg_perfil_tercero.f_dttseg_perfil_terceros("id_tercero = " & int_tercero & " and active = 1 and id_perfil in (select id from seg_perfil where active = 1 and paraCliente = 1)", "", "id_perfil", web.f_str_empresaActual)
         If dtt_perfilTerceros.Rows.Count > 0 Then
@@ -140,7 +136,6 @@ Partial Class controles_ter_pop_crearUsuario
 
         Me.drp_perfil.CssClass = "drp"
         Me.txt_login.CssClass = "lbl"
-        Me.txt_email.Text = ""
         Me.txt_email.Text = lbl_emailinfo.Text
 
         '*** Etiquetas estáticas

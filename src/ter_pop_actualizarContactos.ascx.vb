@@ -34,7 +34,6 @@ Partial Class controles_ter_pop_actualizarContactos
 
     Protected Sub btn_aceptar_Click(sender As Object, e As ImageClickEventArgs) Handles btn_aceptar.Click
         lbl_mensaje.Text = ""
-        Dim str_msg As String = ""
         Dim tercerosuc As capadatos.samm_datos.ter_sucursal = Nothing
         Dim tercerocab As capadatos.samm_datos.ter_tercero = Nothing
         Dim str_actualizar As String = ""
