@@ -1,4 +1,4 @@
-''' <summary>Issue 11: unify a partner, a branch or a contact through its form page's unify popup.
+''' <summary>Unify a partner, a branch or a contact through its form page's unify popup.
 ''' Rows in ids 1100-1199: each job has its own origin, destination and the rows that point at the
 ''' origin; after unifying every one of them points at the destination and the origin is inactive.</summary>
 <Collection("sitio")>
