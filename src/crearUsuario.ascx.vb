@@ -84,9 +84,9 @@ Partial Class controles_ter_pop_crearUsuario
             str_filtro = "id in (select id_perfil from seg_perfil_tercero where active = 1 and id_tercero = " & int_tercero & ") and paraCliente = 1"
         Else
             If p_str_tercero.Split("-").Length = 1 Then
-                If p_str_tercero.Split("-")(0).ToString = "c" Then
+                If p_str_tercero.Split("-")(0) = "c" Then
                     str_filtro = "paraCliente=1"
-                ElseIf p_str_tercero.Split("-")(0).ToString = "p" Then
+                ElseIf p_str_tercero.Split("-")(0) = "p" Then
                     str_filtro = "paraProveedor=1"
                 End If
             ElseIf p_str_tercero.Split("-").Length = 2 Then
