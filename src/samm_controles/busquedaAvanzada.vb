@@ -19,7 +19,7 @@ Namespace Global.samm_controles
         ''' <summary>Table whose view is searched, e.g. "ter_sucursal" or "cat_catalogo.equipo".</summary>
         Public Property a_str_tabla() As String
             Get
-                Return f_str_estado("a_str_tabla")
+                Return f_str_estado(ViewState, "a_str_tabla")
             End Get
             Set(ByVal value As String)
                 ViewState("a_str_tabla") = value
@@ -29,7 +29,7 @@ Namespace Global.samm_controles
         ''' <summary>Column shown and searched.</summary>
         Public Property a_str_campoTexto() As String
             Get
-                Return f_str_estado("a_str_campoTexto")
+                Return f_str_estado(ViewState, "a_str_campoTexto")
             End Get
             Set(ByVal value As String)
                 ViewState("a_str_campoTexto") = value
@@ -39,7 +39,7 @@ Namespace Global.samm_controles
         ''' <summary>SQL condition that every result must meet ("" none).</summary>
         Public Property a_str_filtros() As String
             Get
-                Return f_str_estado("a_str_filtros")
+                Return f_str_estado(ViewState, "a_str_filtros")
             End Get
             Set(ByVal value As String)
                 ViewState("a_str_filtros") = value
@@ -49,7 +49,7 @@ Namespace Global.samm_controles
         ''' <summary>A second SQL condition, set for the moment ("" none).</summary>
         Public Property a_str_filtroTemporal() As String
             Get
-                Return f_str_estado("a_str_filtroTemporal")
+                Return f_str_estado(ViewState, "a_str_filtroTemporal")
             End Get
             Set(ByVal value As String)
                 ViewState("a_str_filtroTemporal") = value
@@ -67,8 +67,8 @@ Namespace Global.samm_controles
             End Set
         End Property
 
-        Private Function f_str_estado(ByVal p_str_clave As String) As String
-            Dim obj As Object = ViewState(p_str_clave)
+        Friend Shared Function f_str_estado(ByVal p_stb_estado As StateBag, ByVal p_str_clave As String) As String
+            Dim obj As Object = p_stb_estado(p_str_clave)
             Return If(obj Is Nothing, "", CStr(obj))
         End Function
 

@@ -17,8 +17,7 @@ Namespace Global.samm_controles
         ''' <summary>Table of the records, e.g. "ter_tercero".</summary>
         Public Property a_str_tabla() As String
             Get
-                Dim obj As Object = ViewState("a_str_tabla")
-                Return If(obj Is Nothing, "", CStr(obj))
+                Return busquedaAvanzada.f_str_estado(ViewState, "a_str_tabla")
             End Get
             Set(ByVal value As String)
                 ViewState("a_str_tabla") = value
@@ -28,8 +27,7 @@ Namespace Global.samm_controles
         ''' <summary>Column that names a record, e.g. "tercero".</summary>
         Public Property a_str_campoTexto() As String
             Get
-                Dim obj As Object = ViewState("a_str_campoTexto")
-                Return If(obj Is Nothing, "", CStr(obj))
+                Return busquedaAvanzada.f_str_estado(ViewState, "a_str_campoTexto")
             End Get
             Set(ByVal value As String)
                 ViewState("a_str_campoTexto") = value

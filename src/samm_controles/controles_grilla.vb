@@ -43,8 +43,7 @@ Namespace Global.samm_controles
         ''' <summary>Comma list of columns whose texts are shown uncut.</summary>
         Public Property a_str_columnasTextoCompleto() As String
             Get
-                Dim obj As Object = ViewState("a_str_columnasTextoCompleto")
-                Return If(obj Is Nothing, "", CStr(obj))
+                Return busquedaAvanzada.f_str_estado(ViewState, "a_str_columnasTextoCompleto")
             End Get
             Set(ByVal value As String)
                 ViewState("a_str_columnasTextoCompleto") = value
@@ -63,8 +62,7 @@ Namespace Global.samm_controles
         ''' <summary>Current DataView sort ("" none).</summary>
         Private Property a_str_orden() As String
             Get
-                Dim obj As Object = ViewState("a_str_orden")
-                Return If(obj Is Nothing, "", CStr(obj))
+                Return busquedaAvanzada.f_str_estado(ViewState, "a_str_orden")
             End Get
             Set(ByVal value As String)
                 ViewState("a_str_orden") = value
